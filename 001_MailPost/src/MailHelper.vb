@@ -187,9 +187,12 @@ Public Class MailHelper
                     If filepath.ToLower.StartsWith("http://") Then
                         ' Get Image from URL. This will raise an Error if the the image was not found
                         Dim request As System.Net.WebRequest = System.Net.WebRequest.Create(filepath)
-                        ' The response stream stays open until the streams are closed after Send.
                         Dim response As System.Net.HttpWebResponse = CType(request.GetResponse(), System.Net.HttpWebResponse)
-                        Dim input As Stream = response.GetResponseStream()
+                        ' Copied into memory: Mono's SmtpClient reads a linked resource's Length,
+                        ' which a response stream does not support.
+                        Dim input As New MemoryStream()
+                        response.GetResponseStream().CopyTo(input)
+                        input.Position = 0
                         ' Convert it to a LinkedResource which will be used from the
                         ' EMail template to display the image
                         linkImage = New LinkedResource(input)

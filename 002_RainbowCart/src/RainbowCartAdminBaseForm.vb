@@ -37,7 +37,7 @@ Public MustInherit Class RainbowCartAdminBaseForm
 
 		CheckSecurity()
 
-        Dim AdminHeader = sAppPath & "admin_Header." & Extension2
+        Dim AdminHeader = sAppPath & "Admin_Header." & Extension2
         Dim AdminSubmenu = sAppPath & "Admin_Submenu." & Extension2
         Dim AdminFooter = sAppPath & "Admin_Footer." & Extension2
 

@@ -17,7 +17,7 @@ Public Class RainbowCartCore
    Protected sDBPath As String = BuildPath(System.Web.HttpContext.Current.Request.PhysicalApplicationPath)
 
    Protected strConn As Object = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sDBPath & dbFolder & "\my#shop.mdb" & ";Jet OLEDB:Database Password=" & strPassword & ";User ID=" & strLogin
-   Protected sAppPath As String = Left(HttpContext.Current.Request("PATH_TRANSLATED"), InStrRev(HttpContext.Current.Request("PATH_TRANSLATED"), "\"))
+   Protected sAppPath As String = Left(HttpContext.Current.Request("PATH_TRANSLATED"), InStrRev(HttpContext.Current.Request("PATH_TRANSLATED"), IO.Path.DirectorySeparatorChar))
    Protected Extension As String = "aspx"
    Protected Extension2 As String = "htm"
    Protected HTTP_REFERER As String = System.Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER")
@@ -101,7 +101,7 @@ Public Class RainbowCartCore
 
    End Sub
 
-   Public Sub Parse(ByVal sTplName, ByVal bRepeat)
+   Public Sub Parse(ByVal sTplName, Optional ByVal bRepeat = True)
        If ParsedBlocks.ContainsKey(sTplName) Then
            If bRepeat Then
                ParsedBlocks.Item(sTplName) = ParsedBlocks.Item(sTplName) & ProceedTpl(DBlocks.Item(sTplName))
@@ -452,7 +452,7 @@ Public Class RainbowCartCore
 
    End Function
 
-   Public Function ToSQL(ByVal [Value] As String, ByVal sType As String) As Object
+   Public Function ToSQL(ByVal [Value] As String, Optional ByVal sType As String = "Text") As Object
        'retvalue = SQL 字串
        Dim RetValue As String = [Value]
 

@@ -1,3 +1,4 @@
+Imports RainbowCart.AppHelper
 Public Class reg_preview
     Inherits RainbowCartBaseForm
 

@@ -1,0 +1,2 @@
+<%@ Page Inherits="RainbowCart.reg_detectname" %>
+<html><body><%= message %></body></html>
