@@ -15,7 +15,7 @@ LICENCE_PORT=${LICENCE_PORT:-8091}
 if [ -z "$NO_BUILD" ]; then
   dotnet build "$ROOT/002_RainbowCart/src/RainbowCart.vbproj" -nologo -v q
 fi
-mkdir -p "$RUN/mail" "$RUN/nginx"
+mkdir -p "$RUN/mail/cur" "$RUN/mail/new" "$RUN/mail/tmp" "$RUN/nginx"
 DB="$WEBROOT/App_Data/my#shop.mdb"
 [ -f "$DB" ] || sqlite3 "$DB" < "$WEBROOT/App_Data/schema.sql"
 

@@ -70,6 +70,7 @@ Public Class admin_client_detail : Inherits RainbowCartAdminBaseForm
             SetVar("IP", GetValue(dr, "IP"))
 
             '修改 Kou 的做法 20040304
+            SetVar("DListShowKou", "") ' UpdateData's KouDefine has already filled the list once
             Dim kou = KouDefine(GetValue(dr, "UserType"))
 
             SetVar("UserKou", kou)

@@ -67,6 +67,7 @@ Public Class admin_ad
                 SetVar("iCounter", i)
             End If
             Parse("DListAD", True)
+            SetVar("target" & GetValue(drData, "target"), "") ' else the next row's select keeps this option selected too
         End While
         drData.Close()
         drData = Nothing

@@ -127,7 +127,7 @@ Public Class admin_order
         sCondition = sCondition & Session("admin_order_sSearch")
 
 
-        iTotalCount = DLookUp("OrderList", "count(1)", "del=false" & SearchString)
+        iTotalCount = DLookUp("OrderList", "count(1)", "del=false" & Session("admin_order_sSearch"))
         ' CLng rounds, so the next line adds a page when rounding went down. For example, 25 rows
         ' gives 2.5, which becomes 2, then 3. With 31 rows, 3.1 becomes 3, then 4.
         pageCount = CLng(iTotalCount / pageSize)

@@ -72,10 +72,10 @@ Public Class reg_check
         Dim sb As New StringBuilder
         If list Is Nothing Then Return ""
         For Each item As String In list.Split(","c)
-            Dim id As String = item.Trim()
-            If Regex.IsMatch(id, "^\d+$") Then
+            Dim id As String = item.Trim().Trim("'"c)
+            If Regex.IsMatch(id, "^[A-Za-z0-9]+$") Then
                 If sb.Length > 0 Then sb.Append(",")
-                sb.Append(id)
+                sb.Append("'" & id & "'")
             End If
         Next
         Return sb.ToString
@@ -128,7 +128,7 @@ Public Class reg_check
         params.Add(New Object() {"@Address", Address})
         params.Add(New Object() {"@UserMail", UserMail})
         params.Add(New Object() {"@RecUserName", RecUserName})
-        params.Add(New Object() {"@OrderSum", OrderSum})
+        params.Add(New Object() {"@OrderSum", CDec(OrderSum)})
         params.Add(New Object() {"@RecAddress", RecAddress})
         params.Add(New Object() {"@pei", recpei})
         params.Add(New Object() {"@fei", fei})

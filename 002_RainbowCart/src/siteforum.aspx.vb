@@ -81,6 +81,8 @@ Public Class siteforum
             SetVar("SiteforumIP", SiteforumIP)
             If SiteforumReplay = "" Then
                 SetVar("SiteforumNoReplayRecords", "")
+            Else
+                Parse("SiteforumNoReplayRecords", False)
             End If
             Parse("DListSiteforum")
             Index = Index + 1

@@ -168,6 +168,20 @@ Public Class Browser
         Return Text(client.PostAsync(shop.BaseUrl & path, New FormUrlEncodedContent(pairs)).Result)
     End Function
 
+    ''' <summary>Posts name, value, ... and one file as multipart/form-data, as a form with a file field does.</summary>
+    Public Function PostFile(ByVal path As String, ByVal fileField As String, ByVal fileName As String, ByVal data() As Byte, ByVal ParamArray fields() As String) As String
+        Dim form As New MultipartFormDataContent()
+        For i As Integer = 0 To fields.Length - 1 Step 2
+            Dim part As New StringContent(fields(i + 1))
+            part.Headers.Add("Content-Disposition", "form-data; name=""" & fields(i) & """")
+            form.Add(part)
+        Next
+        Dim file As New ByteArrayContent(data)
+        file.Headers.Add("Content-Disposition", "form-data; name=""" & fileField & """; filename=""" & fileName & """")
+        form.Add(file)
+        Return Text(client.PostAsync(shop.BaseUrl & path, form).Result)
+    End Function
+
     Public Function Bytes(ByVal path As String) As Byte()
         Return client.GetByteArrayAsync(shop.BaseUrl & path).Result
     End Function

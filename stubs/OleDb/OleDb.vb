@@ -3,8 +3,9 @@
 ' of the project's own wins over the one in System.Data), and hands on to SQLite through
 ' Mono.Data.Sqlite. It gives the code the Jet behaviour it relies on: "top N" (also in a
 ' parenthesised sub-select), "now" and "now()", #date# literals, parameters bound by position
-' whatever their names, and "\" in the Data Source path. Text columns compare without case
-' through the schema (COLLATE NOCASE); WAL and a busy timeout let a reader stay open while others write.
+' whatever their names, date text bound to a date column stored as a date, and "\" in the Data
+' Source path. Text columns compare without case through the schema (COLLATE NOCASE); WAL and a
+' busy timeout let a reader stay open while others write.
 Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
 
@@ -87,8 +88,13 @@ Namespace Global.System.Data.OleDb
         Private Function Build() As SqliteCommand
             Dim cmd As New SqliteCommand(JetSql.Translate(sql), connection.Inner)
             If Transaction IsNot Nothing Then cmd.Transaction = Transaction.Inner
+            Dim dates As New List(Of Boolean)
+            If Parameters.Values.Count > 0 Then dates = JetSql.DateTargets(sql, connection.Inner)
             For i As Integer = 0 To Parameters.Values.Count - 1
-                cmd.Parameters.AddWithValue("@p" & i, JetSql.ToSqlite(Parameters.Values(i)))
+                Dim value As Object = Parameters.Values(i), d As DateTime
+                ' Jet stores date text bound to a date column as a date; SQLite would keep the text.
+                If i < dates.Count AndAlso dates(i) AndAlso TypeOf value Is String AndAlso DateTime.TryParse(CStr(value), d) Then value = d
+                cmd.Parameters.AddWithValue("@p" & i, JetSql.ToSqlite(value))
             Next
             Return cmd
         End Function
@@ -169,6 +175,35 @@ Namespace Global.System.Data.OleDb
                 sql = sql.Substring(0, t.Index) & value & sql.Substring(t.Index + t.Length)
             Next
             Return sql
+        End Function
+
+        ''' <summary>For each parameter of an insert or update, by position, whether it is bound to a DATETIME column.</summary>
+        Friend Function DateTargets(ByVal sql As String, ByVal cn As SqliteConnection) As List(Of Boolean)
+            Dim masked As String = Mask(sql), columns As New List(Of String), result As New List(Of Boolean)
+            Dim m As Match = Regex.Match(masked, "^\s*insert\s+into\s+\[?(\w+)\]?\s*\(([^)]*)\)\s*values\s*\(([^)]*)\)", RegexOptions.IgnoreCase)
+            If m.Success Then
+                Dim names() As String = m.Groups(2).Value.Split(","c), values() As String = m.Groups(3).Value.Split(","c)
+                For i As Integer = 0 To Math.Min(names.Length, values.Length) - 1
+                    If Regex.IsMatch(values(i), "^\s*(@\w+|\?)\s*$") Then columns.Add(names(i).Trim(" "c, "["c, "]"c))
+                Next
+            Else
+                m = Regex.Match(masked, "^\s*update\s+\[?(\w+)", RegexOptions.IgnoreCase)
+                If Not m.Success Then Return result
+                For Each a As Match In Regex.Matches(masked, "(?:\[?(\w+)\]?\s*=\s*)?(@\w+|\?)")
+                    columns.Add(a.Groups(1).Value)
+                Next
+            End If
+            If columns.Count = 0 Then Return result
+            Dim dateColumns As New List(Of String)
+            Using info As New SqliteCommand("pragma table_info(" & m.Groups(1).Value & ")", cn), r As SqliteDataReader = info.ExecuteReader()
+                While r.Read()
+                    If String.Equals(CStr(r("type")), "DATETIME", StringComparison.OrdinalIgnoreCase) Then dateColumns.Add(CStr(r("name")).ToLowerInvariant())
+                End While
+            End Using
+            For Each c As String In columns
+                result.Add(dateColumns.Contains(c.ToLowerInvariant()))
+            Next
+            Return result
         End Function
 
         ''' <summary>The SQL with the inside of each quoted text blanked out.</summary>

@@ -1,0 +1,1 @@
+<%@ Application Inherits="RainbowCart.Global_asax" %>

@@ -1,0 +1,1 @@
+<%@ Page Inherits="RainbowCart.acceptant_step" %>

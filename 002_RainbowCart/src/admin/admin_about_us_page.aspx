@@ -1,0 +1,1 @@
+<%@ Page Inherits="RainbowCart.admin_about_us_page" %>

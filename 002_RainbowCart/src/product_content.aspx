@@ -1,0 +1,1 @@
+<%@ Page Inherits="RainbowCart.product_content" %>

@@ -1,0 +1,109 @@
+Public Class AdminTests
+    Implements IClassFixture(Of Shop)
+
+    Private ReadOnly shop As Shop
+
+    Public Sub New(ByVal shop As Shop)
+        Me.shop = shop
+    End Sub
+
+    <Fact>
+    Public Sub SignInWithCodeFromPictureAndWrongPasswordRefused()
+        Dim admin As Browser = shop.NewBrowser()
+        Assert.Contains("授權序號", admin.AdminSignIn())
+        Assert.EndsWith("admin/admin.aspx", admin.LastUrl)
+
+        Dim other As Browser = shop.NewBrowser()
+        Assert.Contains("帳號/密碼 錯誤!!", other.AdminSignIn("admin", "wrong"))
+        Assert.Contains("admin_login.aspx", other.LastUrl)
+    End Sub
+
+    <Fact>
+    Public Sub PageWithoutSignInGoesToLoginAndWithoutFlagIsRefused()
+        Dim guest As Browser = shop.NewBrowser()
+        guest.Get("admin/admin_config.aspx")
+        Assert.Contains("admin/admin_login.aspx", guest.LastUrl)
+
+        shop.Exec("insert into Admin(username, password, flag) values(?, ?, ?)", "newsonly", "pw", "news")
+        Dim limited As Browser = shop.NewBrowser()
+        limited.AdminSignIn("newsonly", "pw")
+        Dim body As String = limited.Get("admin/admin_config.aspx")
+        Assert.Contains("您沒有操作這項功能的權限!!", body)
+        Assert.DoesNotContain("name=""Sitename""", body)
+    End Sub
+
+    <Fact>
+    Public Sub SettingSavedShowsOnStorefront()
+        Dim admin As Browser = shop.NewBrowser()
+        admin.AdminSignIn()
+        Dim body As String = admin.Post("admin/admin_config.aspx", "Sitename", "測試商店名", "iSitename", "我的網路商店", "send", "儲存")
+        Assert.Contains("更新成功!!", body)
+        Assert.Equal("測試商店名", shop.Scalar("select config_value from config where config_variable='Sitename'"))
+        Assert.Contains("測試商店名", shop.NewBrowser().Get("main.aspx"))
+    End Sub
+
+    <Fact>
+    Public Sub CustomHomeShownAtDefaultOnceTurnedOn()
+        Dim admin As Browser = shop.NewBrowser()
+        admin.AdminSignIn()
+        admin.Post("admin/admin_portal.aspx", "UsedCustomHome", "on", "PostForm_PostBodyRichText", "<p>自訂首頁內容</p>", "send", "儲存")
+        Dim visitor As Browser = shop.NewBrowser()
+        Assert.Contains("<p>自訂首頁內容</p>", visitor.Get("default.aspx"))
+        Assert.EndsWith("portal.aspx", visitor.LastUrl)
+    End Sub
+
+    <Fact>
+    Public Sub ContentPageSavedShowsOnPage()
+        Dim admin As Browser = shop.NewBrowser()
+        admin.AdminSignIn()
+        admin.Post("admin/admin_about_us_page.aspx?page=page3", "PageName", "退換貨說明", "PostForm_PostBodyRichText", "<p>七天內可退貨</p>", "btnUpdate", "儲存")
+        Dim body As String = shop.NewBrowser().Get("page.aspx?page=3")
+        Assert.Contains("退換貨說明", body)
+        Assert.Contains("<p>七天內可退貨</p>", body)
+    End Sub
+
+    <Fact>
+    Public Sub AdministratorAddedRenamedGivenFlagsAndDeleted()
+        Dim admin As Browser = shop.NewBrowser()
+        admin.AdminSignIn()
+        Assert.Contains("mgr1", admin.Post("admin/admin_manager.aspx", "username", "mgr1", "password", "pw1", "btnAdd", "新增"))
+        admin.Post("admin/admin_manager_detail.aspx?username=mgr1", "username", "mgr2", "password", "pw2", "btnUpdate", "修改")
+        Assert.Contains("修改成功!!", admin.Post("admin/admin_manager_power.aspx", "username", "mgr2", "flag", "config", "btnUpdatePower", "儲存"))
+
+        Dim mgr As Browser = shop.NewBrowser()
+        mgr.AdminSignIn("mgr2", "pw2")
+        Assert.Contains("name=""Sitename""", mgr.Get("admin/admin_config.aspx"))
+        Assert.Contains("您沒有操作這項功能的權限!!", mgr.Get("admin/admin_manager.aspx"))
+
+        Assert.DoesNotContain("mgr2", admin.Post("admin/admin_manager.aspx", "username", "mgr2", "btnDelete", "刪除"))
+        Assert.Equal(0L, shop.Scalar("select count(*) from Admin where username in ('mgr1', 'mgr2')"))
+    End Sub
+
+    <Fact>
+    Public Sub ClearAllEmptiesOnlyTheChosenTable()
+        shop.Exec("insert into news(NewsTitle) values(?)", "要清除的消息")
+        shop.Exec("insert into faq(Query, Answer) values(?, ?)", "留下的問題", "答")
+        Dim admin As Browser = shop.NewBrowser()
+        admin.AdminSignIn()
+        Assert.Contains("清除完成!!", admin.Get("admin/admin_clearall.aspx?del=news"))
+        Assert.Equal(0L, shop.Scalar("select count(*) from news"))
+        Assert.Equal(1L, shop.Scalar("select count(*) from faq where Query='留下的問題'"))
+    End Sub
+
+    <Fact>
+    Public Sub RegistrationRefusedByLicenceServiceWithItsReason()
+        Dim admin As Browser = shop.NewBrowser()
+        admin.AdminSignIn()
+        Dim form As String = admin.Get("admin/admin_reg.aspx")
+        Dim body As String = admin.Post("admin/admin_reg.aspx",
+            "__VIEWSTATE", Hidden(form, "__VIEWSTATE"), "__EVENTVALIDATION", Hidden(form, "__EVENTVALIDATION"),
+            "txSN1", "AAAAA", "txSN2", "BBBBB", "txSN3", "CCCCC", "txSN4", "DDDDD", "txSN5", "EEEEE",
+            "txSiteUrl", "127.0.0.1", "txEmail", "owner@example.com", "btnReg", "線上註冊")
+        Assert.Matches("<span id=""message""[^>]*>[^<]*拒絕[^<]*</span>", body)
+        Assert.Equal("", shop.Scalar("select config_value from config where config_variable='SerialNo'"))
+    End Sub
+
+    Private Shared Function Hidden(ByVal html As String, ByVal name As String) As String
+        Return Regex.Match(html, "id=""" & name & """ value=""([^""]*)""").Groups(1).Value
+    End Function
+End Class
