@@ -1,9 +1,14 @@
 ''' <summary>
-''' Counts the sessions in Application("OnlineUsersCount"), which AppHelper.GetOnlineUsersCount
+''' Refreshes the registration hash from the licence service when the application starts, and
+''' counts the sessions in Application("OnlineUsersCount"), which AppHelper.GetOnlineUsersCount
 ''' reads for the footer's online users.
 ''' </summary>
 Public Class Global_asax
     Inherits System.Web.HttpApplication
+
+    Sub Application_Start(ByVal sender As Object, ByVal e As EventArgs)
+        AppHelper.GetRegHashFromServer()
+    End Sub
 
     Sub Session_Start(ByVal sender As Object, ByVal e As EventArgs)
         Application.Lock()

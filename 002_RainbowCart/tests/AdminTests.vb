@@ -103,6 +103,20 @@ Public Class AdminTests
         Assert.Equal("", shop.Scalar("select config_value from config where config_variable='SerialNo'"))
     End Sub
 
+    <Fact>
+    Public Sub HashRefreshAtStartKeepsUrlHashWhenTheServiceFaults()
+        shop.Exec("update config set config_value=? where config_variable='SerialNo'", "AAAAA-BBBBB-CCCCC-DDDDD-EEEEE")
+        shop.Exec("update config set config_value=? where config_variable='UrlHash'", "kept")
+        Dim log As String = Path.Combine(Path.GetDirectoryName(shop.WebRoot), "run", "licence.log")
+        Dim calls As Integer = Regex.Matches(File.ReadAllText(log), "POST").Count
+        File.SetLastWriteTimeUtc(Path.Combine(shop.WebRoot, "web.config"), DateTime.UtcNow)
+        Threading.Thread.Sleep(2000)
+        shop.NewBrowser().Get("main.aspx")
+        Assert.Equal(calls + 1, Regex.Matches(File.ReadAllText(log), "POST").Count)
+        Assert.Equal("kept", shop.Scalar("select config_value from config where config_variable='UrlHash'"))
+        shop.Exec("update config set config_value='' where config_variable in ('SerialNo', 'UrlHash')")
+    End Sub
+
     Private Shared Function Hidden(ByVal html As String, ByVal name As String) As String
         Return Regex.Match(html, "id=""" & name & """ value=""([^""]*)""").Groups(1).Value
     End Function
