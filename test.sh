@@ -9,7 +9,11 @@ for p in 001_MailPost/tests/MailPost.Tests 002_RainbowCart/tests/RainbowCart.Tes
   dotnet build "$ROOT/$p.vbproj" -nologo -v q
 done
 status=0
+log=$(mktemp)
 for p in 001_MailPost/tests/bin/Debug/net48/MailPost.Tests.dll 002_RainbowCart/tests/bin/Debug/net48/RainbowCart.Tests.dll; do
-  mono "$XUNIT" "$ROOT/$p" -parallel none -noshadow "$@" || status=1
+  mono "$XUNIT" "$ROOT/$p" -parallel none -noshadow "$@" | tee -a "$log" || status=1
+  [ "${PIPESTATUS[0]}" = 0 ] || status=1
 done
+awk '/Total: [0-9]+, Errors/ { gsub(",", ""); t += $3; f += $5 + $7 } END { print t - f " passed, " f " failed" }' "$log"
+rm -f "$log"
 exit $status
