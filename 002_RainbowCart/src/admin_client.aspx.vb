@@ -45,7 +45,7 @@ Public Class admin_client : Inherits RainbowCartAdminBaseForm
         sSearch &= Session("admin_client_sSearch")
 
         Dim cnt As Object
-        cnt = DLookUp("UserMain", "count(1)", "UserNum is not null and Status <> '刪除'" & Session("admin_client_sSearch"))
+        cnt = DSQLLookUp("select count(1) from UserMain" & sSearch)
 
         Dim TotalPages
         TotalPages = CLng(cnt / PageSize)
