@@ -8,15 +8,9 @@ Public Class AdminCatalogTests
         Me.shop = shop
     End Sub
 
-    Private Function Admin() As Browser
-        Dim b As Browser = shop.NewBrowser()
-        b.AdminSignIn()
-        Return b
-    End Function
-
     <Fact>
     Public Sub CategoryTreeIsBuiltRenamedAndTrimmed()
-        Dim b As Browser = Admin()
+        Dim b As Browser = shop.NewAdmin()
         b.Post("admin/admin_prod2_add.aspx", "LarSeq", "71", "LarCode", "文具", "send", "新增")
         b.Post("admin/admin_prod2_add.aspx", "LarSeq", "72", "LarCode", "書籍", "send", "新增")
         b.Post("admin/admin_prod3_add.aspx?LarSeq=71&LarCode=" & Uri.EscapeDataString("文具"), "MinCode", "鋼筆", "send", "新增")
@@ -45,7 +39,7 @@ Public Class AdminCatalogTests
 
     <Fact>
     Public Sub ProductIsAddedEditedFoundTakenOfflineAndDeleted()
-        Dim b As Browser = Admin()
+        Dim b As Browser = shop.NewAdmin()
         b.Post("admin/admin_prod_manage_add.aspx", ProductFields("萬年鋼筆", "1").Concat({"btnAdd", "新增"}).ToArray())
         Dim num As String = shop.Scalar("select ProdNum from ProdMain where ProdId='PM01'").ToString()
         Assert.Contains("萬年鋼筆", b.Get("newgoods.aspx"))
@@ -72,7 +66,7 @@ Public Class AdminCatalogTests
             shop.Exec("insert into ProdMain(ProdId, ProdName, Online) values(?, '填充', 0)", "FILL" & i)
         Next
         Try
-            Dim b As Browser = Admin()
+            Dim b As Browser = shop.NewAdmin()
             Dim page As String = b.Post("admin/admin_prod_manage_add.aspx", ProductFields("多出的", "1").Concat({"btnAdd", "新增"}).ToArray())
             Assert.Contains("您尚未註冊啟動，只能新增 10項產品。", page)
             Assert.Equal(0L, shop.Scalar("select count(*) from ProdMain where ProdName='多出的'"))
@@ -83,29 +77,20 @@ Public Class AdminCatalogTests
 
     <Fact>
     Public Sub PictureIsUploadedAndAWrongTypeRefused()
-        Dim b As Browser = Admin()
+        Dim b As Browser = shop.NewAdmin()
         Dim url As String = "admin/admin_upload.aspx?uppath=prev&ProdId=UP01&frmname=ImgPrev"
         Dim gif() As Byte = Convert.FromBase64String("R0lGODlhAQABAIAAAP///wAAACH5BAEAAAAALAAAAAABAAEAAAICRAEAOw==")
 
-        Dim page As String = b.PostFile(url, "file1", "photo.gif", gif, Hidden(b.Get(url)))
+        Dim page As String = b.PostFile(url, "file1", "photo.gif", gif, Browser.HiddenFields(b.Get(url)).Concat({"btnUpload", "上傳"}).ToArray())
         Assert.Contains("<IMG SRC=../pic/prev/UP01.gif>", page)
         Assert.Contains("prodtable.ImgPrev.value =""pic/prev/UP01.gif""", page)
         Assert.Equal(gif, File.ReadAllBytes(Path.Combine(shop.WebRoot, "pic", "prev", "UP01.gif")))
 
-        page = b.PostFile(url, "file1", "notes.txt", gif, Hidden(b.Get(url)))
+        page = b.PostFile(url, "file1", "notes.txt", gif, Browser.HiddenFields(b.Get(url)).Concat({"btnUpload", "上傳"}).ToArray())
         Assert.Contains("請確認上傳的圖片類型為 jpg 或者 gif", page)
         Assert.False(File.Exists(Path.Combine(shop.WebRoot, "pic", "prev", "UP01.txt")))
     End Sub
 
-    ''' <summary>The page's hidden fields and its upload button, as the browser posts them.</summary>
-    Private Shared Function Hidden(ByVal page As String) As String()
-        Dim fields As New List(Of String)
-        For Each m As Match In Regex.Matches(page, "<input type=""hidden"" name=""([^""]+)"" id=""[^""]*"" value=""([^""]*)""")
-            fields.AddRange({m.Groups(1).Value, m.Groups(2).Value})
-        Next
-        fields.AddRange({"btnUpload", "上傳"})
-        Return fields.ToArray()
-    End Function
 
     <Fact>
     Public Sub StorefrontOrderIsListedFoundChangedAndReadOnlyAt99()
@@ -124,7 +109,7 @@ Public Class AdminCatalogTests
         buyer.Post("reg_check.aspx", fields.Concat({"ProductList", productList}).ToArray())
         Dim orderNum As String = shop.Scalar("select OrderNum from OrderList where UserId='order01'").ToString()
 
-        Dim b As Browser = Admin()
+        Dim b As Browser = shop.NewAdmin()
         Assert.Contains(orderNum, b.Get("admin/admin_order.aspx"))
         Assert.Contains(orderNum, b.Post("admin/admin_order.aspx", "OrderNum", orderNum, "Status", "1", "btnSearch", "搜尋"))
         Assert.Contains("沒有符合的訂單", b.Post("admin/admin_order.aspx", "OrderNum", "no-such", "btnSearch", "搜尋"))
@@ -149,7 +134,7 @@ Public Class AdminCatalogTests
     <Fact>
     Public Sub PayAndCarriageTypesAreAddedChangedDeletedAndOfferedAtCheckout()
         shop.Exec("insert into ProdMain(ProdId, ProdName, PriceList, Quantity, Online) values('PT1', '筆記本', 50, 9, 1)")
-        Dim b As Browser = Admin()
+        Dim b As Browser = shop.NewAdmin()
         b.Post("admin/admin_paytype_add.aspx", "paytype", "郵局劃撥", "paymentmessage", "帳號 123", "btnAdd", "新增")
         b.Post("admin/admin_trans_add.aspx", "CarriageType", "超商取貨", "CarriageCost", "60", "btnAdd", "新增")
         Dim payId As String = shop.Scalar("select ID from Paydefault where paytype='郵局劃撥'").ToString()

@@ -13,12 +13,6 @@ Public Class AdminContentTests
         Return CLng(shop.Scalar("select UserNum from UserMain where UserId=?", userid))
     End Function
 
-    Private Function Admin() As Browser
-        Dim b As Browser = shop.NewBrowser()
-        b.AdminSignIn()
-        Return b
-    End Function
-
     ' Members
 
     <Fact>
@@ -26,7 +20,7 @@ Public Class AdminContentTests
         shop.Exec("insert into Kou(UserType, UserKou) values('八折會員', 8)")
         shop.Exec("insert into ProdMain(ProdId, ProdName, PriceList, Online) values('GRADE1', '等級測試商品', 1000, 1)")
         Dim num As Long = AddMember("grade01", "grade01@example.com", "0")
-        Admin().Post("admin/admin_client_detail.aspx?Usernum=" & num, "UserType", "八折會員", "UserName", "grade01", "UserPassword", "pw",
+        shop.NewAdmin().Post("admin/admin_client_detail.aspx?Usernum=" & num, "UserType", "八折會員", "UserName", "grade01", "UserPassword", "pw",
                      "UserMail", "grade01@example.com", "ZipCode", "", "Address", "", "CompPhone", "", "Sex", "1", "Birthday", "",
                      "WantMessage", "0", "Memo", "", "Status", "正常", "send", "送出")
         Assert.Equal(8.0, CDbl(shop.Scalar("select UserKou from UserMain where UserNum=?", num)))
@@ -40,7 +34,7 @@ Public Class AdminContentTests
     <Fact>
     Public Sub DeletedMemberCannotSignIn()
         Dim num As Long = AddMember("gone01", "gone01@example.com", "0")
-        Dim list As String = Admin().Post("admin/admin_client.aspx", "usernum", CStr(num), "btnDelete", "刪除")
+        Dim list As String = shop.NewAdmin().Post("admin/admin_client.aspx", "usernum", CStr(num), "btnDelete", "刪除")
         Assert.DoesNotContain(">gone01<", list)
         Assert.Equal("刪除", shop.Scalar("select Status from UserMain where UserNum=?", num))
         Dim member As Browser = shop.NewBrowser()
@@ -52,14 +46,14 @@ Public Class AdminContentTests
     Public Sub MailingListShowsOnlyMembersWhoWantMessages()
         AddMember("mail01", "wants@example.com", "1")
         AddMember("mail02", "refuses@example.com", "0")
-        Dim page As String = Admin().Get("admin/admin_mail.aspx")
+        Dim page As String = shop.NewAdmin().Get("admin/admin_mail.aspx")
         Assert.Contains("wants@example.com", page)
         Assert.DoesNotContain("refuses@example.com", page)
     End Sub
 
     <Fact>
     Public Sub GradeIsAddedChangedAndDeleted()
-        Dim b As Browser = Admin()
+        Dim b As Browser = shop.NewAdmin()
         Assert.Contains("value=""白金會員""", b.Post("admin/admin_grade_add.aspx", "UserType", "白金會員", "UserKou", "7", "btnAdd", "新增"))
         Dim id As String = CStr(shop.Scalar("select ID from Kou where UserType='白金會員'"))
         Dim page As String = b.Post("admin/admin_grade.aspx", "ID", id, "UserType", "鑽石會員", "UserKou", "6.5", "btnUpdate", "修改")
@@ -76,7 +70,7 @@ Public Class AdminContentTests
         shop.Exec("insert into Feedback(UserName, Comments, Online) values('訪客乙', '不公開的留言', '1')")
         Dim asked As String = CStr(shop.Scalar("select ID from Feedback where Comments='請問何時出貨'"))
         Dim hidden As String = CStr(shop.Scalar("select ID from Feedback where Comments='不公開的留言'"))
-        Dim b As Browser = Admin()
+        Dim b As Browser = shop.NewAdmin()
         b.Post("admin/admin_feedback_detail.aspx?id=" & asked, "Replay", "三天內出貨", "Online", "1", "btnUpdate", "送出")
         Dim list As String = b.Post("admin/admin_feedback_detail.aspx?id=" & hidden, "Replay", "", "Online", "0", "btnUpdate", "送出")
         Assert.Contains("已回覆", list)
@@ -89,7 +83,7 @@ Public Class AdminContentTests
     <Fact>
     Public Sub MessageSentWithAdminHandShowsAsNewInMymsgHand()
         AddMember("hand01", "hand01@example.com", "0")
-        Dim sent As String = Admin().Post("admin/admin_hand.aspx?name=hand01&returnUrl=admin_client.aspx", "neirong", "您的訂單已出貨")
+        Dim sent As String = shop.NewAdmin().Post("admin/admin_hand.aspx?name=hand01&returnUrl=admin_client.aspx", "neirong", "您的訂單已出貨")
         Assert.Contains("location='admin_client.aspx'", sent)
         Dim member As Browser = shop.NewBrowser()
         member.SignIn("hand01", "pw")
@@ -100,7 +94,7 @@ Public Class AdminContentTests
     Public Sub WeekOldMessagesToTheAdministratorGoAndNewerOnesStay()
         shop.Exec("insert into hand(name, neirong, riqi, fname) values('管理員', '十天前的訊息', datetime('now','localtime','-10 days'), 'm1')")
         shop.Exec("insert into hand(name, neirong, riqi, fname) values('管理員', '兩天前的訊息', datetime('now','localtime','-2 days'), 'm1')")
-        Dim b As Browser = Admin()
+        Dim b As Browser = shop.NewAdmin()
         Assert.Contains("十天前的訊息", b.Get("admin/admin_message.aspx"))
         Dim page As String = b.Get("admin/admin_message.aspx?del=week")
         Assert.DoesNotContain("十天前的訊息", page)
@@ -111,7 +105,7 @@ Public Class AdminContentTests
 
     <Fact>
     Public Sub PublishedNewsShowsOnSiteNewsAndUnpublishedDoesNot()
-        Dim b As Browser = Admin()
+        Dim b As Browser = shop.NewAdmin()
         ' Dates typed as a person types them, as Jet takes them for a date column.
         b.Post("admin/admin_news_add.aspx", "NewsTitle", "週年慶開跑", "NewsContain", "全館八折", "PubDate", Today.AddDays(-1).ToString("yyyy/M/d"),
                "OffDate", Today.AddDays(30).ToString("yyyy/M/d"), "btnAdd", "新增")
@@ -125,7 +119,7 @@ Public Class AdminContentTests
 
     <Fact>
     Public Sub FaqEntryAddedAndEditedShowsOnFaqPage()
-        Dim b As Browser = Admin()
+        Dim b As Browser = shop.NewAdmin()
         b.Post("admin/admin_faq_content.aspx", "FaqClass", "付款方式", "FaqQuery", "可以刷卡嗎", "FaqAnswer", "可以", "send", "送出")
         Assert.Contains("可以刷卡嗎", shop.NewBrowser().Get("FAQ.aspx"))
         Dim id As String = CStr(shop.Scalar("select ID from faq where Query='可以刷卡嗎'"))
@@ -136,7 +130,7 @@ Public Class AdminContentTests
 
     <Fact>
     Public Sub MarqueeEntryIsAddedChangedAndDeleted()
-        Dim b As Browser = Admin()
+        Dim b As Browser = shop.NewAdmin()
         Assert.Contains("value=""全館免運""", b.Post("admin/admin_ad_add.aspx", "Content", "全館免運", "Url", "http://example.com/", "target", "_blank", "btnAdd", "新增"))
         Dim id As String = CStr(shop.Scalar("select MarNum from Marquee where Content='全館免運'"))
         Dim page As String = b.Post("admin/admin_ad.aspx", "id", id, "Content", "免運到月底", "Url", "http://example.com/", "target", "_self", "btnUpdate", "修改")

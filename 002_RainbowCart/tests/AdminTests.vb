@@ -34,8 +34,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub SettingSavedShowsOnStorefront()
-        Dim admin As Browser = shop.NewBrowser()
-        admin.AdminSignIn()
+        Dim admin As Browser = shop.NewAdmin()
         Dim body As String = admin.Post("admin/admin_config.aspx", "Sitename", "測試商店名", "iSitename", "我的網路商店", "send", "儲存")
         Assert.Contains("更新成功!!", body)
         Assert.Equal("測試商店名", shop.Scalar("select config_value from config where config_variable='Sitename'"))
@@ -44,8 +43,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub CustomHomeShownAtDefaultOnceTurnedOn()
-        Dim admin As Browser = shop.NewBrowser()
-        admin.AdminSignIn()
+        Dim admin As Browser = shop.NewAdmin()
         admin.Post("admin/admin_portal.aspx", "UsedCustomHome", "on", "PostForm_PostBodyRichText", "<p>自訂首頁內容</p>", "send", "儲存")
         Dim visitor As Browser = shop.NewBrowser()
         Assert.Contains("<p>自訂首頁內容</p>", visitor.Get("default.aspx"))
@@ -54,8 +52,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub ContentPageSavedShowsOnPage()
-        Dim admin As Browser = shop.NewBrowser()
-        admin.AdminSignIn()
+        Dim admin As Browser = shop.NewAdmin()
         admin.Post("admin/admin_about_us_page.aspx?page=page3", "PageName", "退換貨說明", "PostForm_PostBodyRichText", "<p>七天內可退貨</p>", "btnUpdate", "儲存")
         Dim body As String = shop.NewBrowser().Get("page.aspx?page=3")
         Assert.Contains("退換貨說明", body)
@@ -64,8 +61,7 @@ Public Class AdminTests
 
     <Fact>
     Public Sub AdministratorAddedRenamedGivenFlagsAndDeleted()
-        Dim admin As Browser = shop.NewBrowser()
-        admin.AdminSignIn()
+        Dim admin As Browser = shop.NewAdmin()
         Assert.Contains("mgr1", admin.Post("admin/admin_manager.aspx", "username", "mgr1", "password", "pw1", "btnAdd", "新增"))
         admin.Post("admin/admin_manager_detail.aspx?username=mgr1", "username", "mgr2", "password", "pw2", "btnUpdate", "修改")
         Assert.Contains("修改成功!!", admin.Post("admin/admin_manager_power.aspx", "username", "mgr2", "flag", "config", "btnUpdatePower", "儲存"))
@@ -83,8 +79,7 @@ Public Class AdminTests
     Public Sub ClearAllEmptiesOnlyTheChosenTable()
         shop.Exec("insert into news(NewsTitle) values(?)", "要清除的消息")
         shop.Exec("insert into faq(Query, Answer) values(?, ?)", "留下的問題", "答")
-        Dim admin As Browser = shop.NewBrowser()
-        admin.AdminSignIn()
+        Dim admin As Browser = shop.NewAdmin()
         Assert.Contains("清除完成!!", admin.Get("admin/admin_clearall.aspx?del=news"))
         Assert.Equal(0L, shop.Scalar("select count(*) from news"))
         Assert.Equal(1L, shop.Scalar("select count(*) from faq where Query='留下的問題'"))
@@ -92,13 +87,11 @@ Public Class AdminTests
 
     <Fact>
     Public Sub RegistrationRefusedByLicenceServiceWithItsReason()
-        Dim admin As Browser = shop.NewBrowser()
-        admin.AdminSignIn()
+        Dim admin As Browser = shop.NewAdmin()
         Dim form As String = admin.Get("admin/admin_reg.aspx")
-        Dim body As String = admin.Post("admin/admin_reg.aspx",
-            "__VIEWSTATE", Hidden(form, "__VIEWSTATE"), "__EVENTVALIDATION", Hidden(form, "__EVENTVALIDATION"),
+        Dim body As String = admin.Post("admin/admin_reg.aspx", Browser.HiddenFields(form).Concat({
             "txSN1", "AAAAA", "txSN2", "BBBBB", "txSN3", "CCCCC", "txSN4", "DDDDD", "txSN5", "EEEEE",
-            "txSiteUrl", "127.0.0.1", "txEmail", "owner@example.com", "btnReg", "線上註冊")
+            "txSiteUrl", "127.0.0.1", "txEmail", "owner@example.com", "btnReg", "線上註冊"}).ToArray())
         Assert.Matches("<span id=""message""[^>]*>[^<]*拒絕[^<]*</span>", body)
         Assert.Equal("", shop.Scalar("select config_value from config where config_variable='SerialNo'"))
     End Sub
@@ -116,8 +109,4 @@ Public Class AdminTests
         Assert.Equal("kept", shop.Scalar("select config_value from config where config_variable='UrlHash'"))
         shop.Exec("update config set config_value='' where config_variable in ('SerialNo', 'UrlHash')")
     End Sub
-
-    Private Shared Function Hidden(ByVal html As String, ByVal name As String) As String
-        Return Regex.Match(html, "id=""" & name & """ value=""([^""]*)""").Groups(1).Value
-    End Function
 End Class

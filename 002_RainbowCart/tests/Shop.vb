@@ -45,6 +45,12 @@ Public Class Shop
         Return New Browser(Me)
     End Function
 
+    Public Function NewAdmin() As Browser
+        Dim b As Browser = NewBrowser()
+        b.AdminSignIn()
+        Return b
+    End Function
+
     ''' <summary>Runs SQL on the shop's database; ? marks take args in order.</summary>
     Public Function Exec(ByVal sql As String, ByVal ParamArray args() As Object) As Integer
         Using cn As SqliteConnection = Open(), cmd As SqliteCommand = Command(cn, sql, args)
@@ -180,6 +186,15 @@ Public Class Browser
         file.Headers.Add("Content-Disposition", "form-data; name=""" & fileField & """; filename=""" & fileName & """")
         form.Add(file)
         Return Text(client.PostAsync(shop.BaseUrl & path, form).Result)
+    End Function
+
+    ''' <summary>A Web Forms page's hidden fields (view state and the like) as name, value, ...</summary>
+    Public Shared Function HiddenFields(ByVal page As String) As String()
+        Dim fields As New List(Of String)
+        For Each m As Match In Regex.Matches(page, "<input type=""hidden"" name=""([^""]+)"" id=""[^""]*"" value=""([^""]*)""")
+            fields.AddRange({m.Groups(1).Value, m.Groups(2).Value})
+        Next
+        Return fields.ToArray()
     End Function
 
     Public Function Bytes(ByVal path As String) As Byte()
