@@ -301,8 +301,8 @@ Public Class reg_check
         mailtxt = Regex.Replace(mailtxt, "{收貨人電話}", RecTEL)
         mailtxt = Regex.Replace(mailtxt, "{收貨人地址}", String.Format("{0} {1}", RevZipCode, RecAddress))
         '將圖片目錄前面補上"客戶端網站"的絕對路徑，否則以客戶端讀取mail來說，圖片會出不來
-        mailtxt = Regex.Replace(mailtxt, "{SiteUrl}", Request.Url.Host)
-        mailtxt = Regex.Replace(mailtxt, "{客服中心連結}", String.Format("http://{0}/my_msg.aspx", Request.Url.Host))
+        mailtxt = Regex.Replace(mailtxt, "{SiteUrl}", Request.Url.Authority)
+        mailtxt = Regex.Replace(mailtxt, "{客服中心連結}", String.Format("http://{0}/my_msg.aspx", Request.Url.Authority))
         mailtxt = Regex.Replace(mailtxt, "{聯絡電話}", getConfig("Adm_tel"))
         mailtxt = Regex.Replace(mailtxt, "{傳真號碼}", getConfig("Adm_fax"))
         mailtxt = Regex.Replace(mailtxt, "{住址}", getConfig("Adm_addr"))

@@ -21,6 +21,9 @@ Public Class shoppingcart
         End If
         Call ShoppingCart_Update()
         Call ShoppingCart_Show()
+        If Request("payment") = "結帳櫃台" Then
+            Response.Redirect("payment.aspx")
+        End If
 
         If GetParam("ReturnUrl") <> "" Then
             Response.Redirect(GetParam("ReturnUrl"))
@@ -43,10 +46,6 @@ Public Class shoppingcart
         End If
     End Sub
     Sub ShoppingCart_Show()
-        If Request("payment") = "結帳櫃台" Then
-            Response.Redirect("payment.aspx")
-        End If
-
         Dim sSQLCmd, rsData As System.Data.OleDb.OleDbDataReader
         Dim dLastModify, bBrowse, bNoRecords, Index, Total
         Dim CurrentPage, DropdownCurrentPage, lShowNewsPerPage, lCurrentPage
@@ -148,7 +147,7 @@ Public Class shoppingcart
         If MyLen = 0 Then
             ProductList = "'" & ProdId & "'"
         Else
-            If InStr(ProductList, ProdId) <= 0 Then
+            If InStr(ProductList, "'" & ProdId & "'") <= 0 Then
                 ProductList = ProductList & ", '" & ProdId & "'"
             End If
         End If

@@ -118,6 +118,21 @@ Public Class AdminContentTests
     End Sub
 
     <Fact>
+    Public Sub NewsAndGradeWithTextThatIsNoDateOrNumberAreNotStored()
+        Dim b As Browser = shop.NewAdmin()
+        b.Post("admin/admin_news_add.aspx", "NewsTitle", "新品上市", "NewsContain", "歡迎選購", "PubDate", Today.ToString("yyyy/M/d"),
+               "OffDate", Today.AddDays(7).ToString("yyyy/M/d"), "btnAdd", "新增")
+        b.Post("admin/admin_news_add.aspx", "NewsTitle", "沒有日期", "NewsContain", "不該存入", "PubDate", "", "OffDate", "", "btnAdd", "新增")
+        Assert.Equal(0L, shop.Scalar("select count(*) from News where NewsTitle='沒有日期'"))
+        Assert.Contains("新品上市", b.Get("admin/admin_news.aspx"))
+
+        b.Post("admin/admin_grade_add.aspx", "UserType", "九折會員", "UserKou", "9", "btnAdd", "新增")
+        b.Post("admin/admin_grade_add.aspx", "UserType", "沒有折扣", "UserKou", "", "btnAdd", "新增")
+        Assert.Equal(9.0, shop.Scalar("select UserKou from Kou where UserType='九折會員'"))
+        Assert.Equal(0L, shop.Scalar("select count(*) from Kou where UserType='沒有折扣'"))
+    End Sub
+
+    <Fact>
     Public Sub FaqEntryAddedAndEditedShowsOnFaqPage()
         Dim b As Browser = shop.NewAdmin()
         b.Post("admin/admin_faq_content.aspx", "FaqClass", "付款方式", "FaqQuery", "可以刷卡嗎", "FaqAnswer", "可以", "send", "送出")

@@ -38,6 +38,17 @@ Public Class CartTests
 
         b.Post("ShoppingCart.aspx", "ProductList", "CT1", "payment", "結帳櫃台")
         Assert.EndsWith("payment.aspx", b.LastUrl)
+
+        ' Removing the middle one keeps the others, also an id that stands inside another's.
+        AddProduct("APEN01", "鋼筆", 500)
+        AddProduct("INK02", "墨水", 80)
+        AddProduct("PEN01", "原子筆", 20)
+        Dim c As Browser = shop.NewBrowser()
+        c.Get("addorder.aspx?ProdId=APEN01,INK02,PEN01")
+        page = c.Post("ShoppingCart.aspx", "ProductList", "APEN01", "ProductList", "INK02", "ProductList", "PEN01", "Del", "INK02")
+        Assert.Contains("name=""Q_APEN01""", page)
+        Assert.Contains("name=""Q_PEN01""", page)
+        Assert.DoesNotContain("name=""Q_INK02""", page)
     End Sub
 
     <Fact>
@@ -50,7 +61,10 @@ Public Class CartTests
         Dim carriageId As String = shop.Scalar("select Num from Carriage where CarriageType='郵寄'").ToString()
         Dim b As Browser = shop.NewBrowser()
         b.Get("addorder.aspx?ProdId=CK1,CK2")
-        Dim page As String = b.Get("payment.aspx")
+        ' A quantity typed and sent with 結帳櫃台, without 重新計算 first, is kept.
+        Dim page As String = b.Post("ShoppingCart.aspx", "ProductList", "CK1", "ProductList", "CK2", "Q_CK1", "1", "Q_CK2", "3", "payment", "結帳櫃台")
+        Assert.EndsWith("payment.aspx", b.LastUrl)
+        Assert.Contains("<td align=""right"">3</td>", page)
         Assert.Contains("ATM轉帳", page)
         Assert.Contains("郵寄", page)
 
@@ -58,16 +72,18 @@ Public Class CartTests
                                   "UserMail", "buyer-ck@example.com", "RecUserName", "張收貨", "RecAddress", "高雄市"}
         page = b.Post("reg_check.aspx", fields)
         Assert.Contains("ATM轉帳", page)
-        Assert.Contains("訂單總額</td><td align=""right"">1,600<", page)
+        Assert.Contains("訂單總額</td><td align=""right"">2,200<", page)
         Assert.Equal(0L, shop.Scalar("select count(*) from OrderList where UserMail='buyer-ck@example.com'"))
 
         Dim productList As String = Regex.Match(page, "name=""ProductList"" value=""([^""]*)""").Groups(1).Value
         b.Post("reg_check.aspx", fields.Concat({"ProductList", productList}).ToArray())
 
         Dim orderNum As String = shop.Scalar("select OrderNum from OrderList where UserMail='buyer-ck@example.com'").ToString()
-        Assert.Equal(1600D, Convert.ToDecimal(shop.Scalar("select OrderSum from OrderList where OrderNum=?", orderNum)))
+        Assert.Equal(2200D, Convert.ToDecimal(shop.Scalar("select OrderSum from OrderList where OrderNum=?", orderNum)))
         Assert.Equal(2L, shop.Scalar("select count(*) from OrderDetail where OrderNum=?", orderNum))
-        Assert.Equal(2, shop.Mails().Where(Function(m) m.Contains(orderNum)).Count())
+        Assert.Equal(3L, shop.Scalar("select ProdUnit from OrderDetail where OrderNum=? and ProdId='CK2'", orderNum))
+        ' Both notices link to the shop's own address, port included.
+        Assert.Equal(2, shop.Mails().Where(Function(m) m.Contains(orderNum) AndAlso m.Contains(shop.BaseUrl & "my_msg.aspx")).Count())
         Assert.Contains("購物車內沒有商品", b.Get("ShoppingCart.aspx"))
     End Sub
 End Class

@@ -3,9 +3,10 @@
 ' of the project's own wins over the one in System.Data), and hands on to SQLite through
 ' Mono.Data.Sqlite. It gives the code the Jet behaviour it relies on: "top N" (also in a
 ' parenthesised sub-select), "now" and "now()", #date# literals, parameters bound by position
-' whatever their names, date text bound to a date column stored as a date, and "\" in the Data
-' Source path. Text columns compare without case through the schema (COLLATE NOCASE); WAL and a
-' busy timeout let a reader stay open while others write.
+' whatever their names, text bound to a date or number column stored as a date or number (text
+' that does not convert makes the command fail, as Jet's "Data type mismatch" does), and "\" in
+' the Data Source path. Text columns compare without case through the schema (COLLATE NOCASE);
+' WAL and a busy timeout let a reader stay open while others write.
 Imports System.Text.RegularExpressions
 Imports Mono.Data.Sqlite
 
@@ -88,12 +89,20 @@ Namespace Global.System.Data.OleDb
         Private Function Build() As SqliteCommand
             Dim cmd As New SqliteCommand(JetSql.Translate(sql), connection.Inner)
             If Transaction IsNot Nothing Then cmd.Transaction = Transaction.Inner
-            Dim dates As New List(Of Boolean)
-            If Parameters.Values.Count > 0 Then dates = JetSql.DateTargets(sql, connection.Inner)
+            Dim types As New List(Of String)
+            If Parameters.Values.Count > 0 Then types = JetSql.TargetTypes(sql, connection.Inner)
             For i As Integer = 0 To Parameters.Values.Count - 1
-                Dim value As Object = Parameters.Values(i), d As DateTime
-                ' Jet stores date text bound to a date column as a date; SQLite would keep the text.
-                If i < dates.Count AndAlso dates(i) AndAlso TypeOf value Is String AndAlso DateTime.TryParse(CStr(value), d) Then value = d
+                Dim value As Object = Parameters.Values(i), d As DateTime, n As Double
+                Dim target As String = If(i < types.Count, types(i), "")
+                ' Jet stores text bound to a date or number column as a date or number, and refuses
+                ' text that does not convert; SQLite would keep the text.
+                If TypeOf value Is String AndAlso target = "DATETIME" Then
+                    If Not DateTime.TryParse(CStr(value), d) Then Throw New InvalidCastException(JetSql.Mismatch)
+                    value = d
+                ElseIf TypeOf value Is String AndAlso JetSql.NumberTypes.Contains(target) Then
+                    If Not Double.TryParse(CStr(value), n) Then Throw New InvalidCastException(JetSql.Mismatch)
+                    value = n
+                End If
                 cmd.Parameters.AddWithValue("@p" & i, JetSql.ToSqlite(value))
             Next
             Return cmd
@@ -177,9 +186,12 @@ Namespace Global.System.Data.OleDb
             Return sql
         End Function
 
-        ''' <summary>For each parameter of an insert or update, by position, whether it is bound to a DATETIME column.</summary>
-        Friend Function DateTargets(ByVal sql As String, ByVal cn As SqliteConnection) As List(Of Boolean)
-            Dim masked As String = Mask(sql), columns As New List(Of String), result As New List(Of Boolean)
+        Friend Const Mismatch As String = "Data type mismatch in criteria expression."
+        Friend ReadOnly NumberTypes() As String = {"INTEGER", "CURRENCY", "DOUBLE"}
+
+        ''' <summary>For each parameter of an insert or update, by position, the declared type of the column it is bound to.</summary>
+        Friend Function TargetTypes(ByVal sql As String, ByVal cn As SqliteConnection) As List(Of String)
+            Dim masked As String = Mask(sql), columns As New List(Of String), result As New List(Of String)
             Dim m As Match = Regex.Match(masked, "^\s*insert\s+into\s+\[?(\w+)\]?\s*\(([^)]*)\)\s*values\s*\(([^)]*)\)", RegexOptions.IgnoreCase)
             If m.Success Then
                 Dim names() As String = m.Groups(2).Value.Split(","c), values() As String = m.Groups(3).Value.Split(","c)
@@ -194,14 +206,14 @@ Namespace Global.System.Data.OleDb
                 Next
             End If
             If columns.Count = 0 Then Return result
-            Dim dateColumns As New List(Of String)
+            Dim types As New Dictionary(Of String, String)(StringComparer.OrdinalIgnoreCase)
             Using info As New SqliteCommand("pragma table_info(" & m.Groups(1).Value & ")", cn), r As SqliteDataReader = info.ExecuteReader()
                 While r.Read()
-                    If String.Equals(CStr(r("type")), "DATETIME", StringComparison.OrdinalIgnoreCase) Then dateColumns.Add(CStr(r("name")).ToLowerInvariant())
+                    types(CStr(r("name"))) = CStr(r("type")).ToUpperInvariant()
                 End While
             End Using
             For Each c As String In columns
-                result.Add(dateColumns.Contains(c.ToLowerInvariant()))
+                result.Add(If(types.ContainsKey(c), types(c), ""))
             Next
             Return result
         End Function
