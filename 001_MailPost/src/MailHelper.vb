@@ -4,17 +4,16 @@ Imports System.Text.RegularExpressions
 
 
 ''' <summary>
-''' Wraps one System.Net.Mail message and one SMTP client per instance. Every SendEmail call adds
-''' its recipients and attachments to the same mailObj.
+''' Wraps one SMTP client per instance. Every send builds a new mailObj with its own recipients
+''' and attachments.
 ''' </summary>
 Public Class MailHelper
 
 #Region "封包"
     ''' <summary>
-    ''' Created once with the helper, so later sends on the same instance start from whatever
-    ''' earlier sends added.
+    ''' Created anew by each send, so nothing that an earlier send added goes out again.
     ''' </summary>
-    Dim mailObj As New System.Net.Mail.MailMessage()
+    Dim mailObj As System.Net.Mail.MailMessage
     Dim SmtpMail As SmtpClient
 
     Public Sub New(ByVal smtpServer As String)
@@ -99,9 +98,10 @@ Public Class MailHelper
     ''' <param name="Bcc">密件副本</param>
     Public Sub SendEmail(ByVal from As String, ByVal [to] As String, ByVal subject As String, ByVal body As String, ByVal IsBodyHtml As Boolean, ByVal mailPriority As System.Net.Mail.MailPriority, Optional ByVal MailAttachment As Object() = Nothing, Optional ByVal Cc As String = "", Optional ByVal Bcc As String = "")
 
+        mailObj = New System.Net.Mail.MailMessage()
         With mailObj
             ' Recipients are separated by ";". An entry like "Name <a@b>" becomes address "a@b"
-            ' with display name "Name".
+            ' with display name "Name". Empty pieces, e.g. from a trailing ";", are skipped.
             For Each str As String In [to].Split(";")
                 ' Only a "<" after the first character marks a display name. An entry starting
                 ' with "<" is added as it stands.
@@ -110,7 +110,7 @@ Public Class MailHelper
                     Dim EmailAdd As String = Regex.Match(str, "<[^>]*").Value.Replace("<", "")
                     Dim sendTo As New System.Net.Mail.MailAddress(EmailAdd, EmailName)
                     .To.Add(sendTo)
-                Else
+                ElseIf str.Trim <> "" Then
                     .To.Add(str.Trim)
                 End If
             Next
@@ -136,7 +136,13 @@ Public Class MailHelper
             End If
         End With
 
-        SmtpMail.Send(mailObj)
+        ' The attachments are disposed by hand, since Mono's MailMessage.Dispose leaves their files
+        ' open.
+        Try
+            SmtpMail.Send(mailObj)
+        Finally
+            mailObj.Attachments.Dispose()
+        End Try
 
     End Sub
 #End Region
@@ -151,6 +157,7 @@ Public Class MailHelper
         End If
         Dim ResoucesList As New ArrayList
 
+        mailObj = New System.Net.Mail.MailMessage()
         With mailObj
             For Each str As String In [to].Split(";")
                 If str.IndexOf("<") > 0 Then
@@ -158,7 +165,7 @@ Public Class MailHelper
                     Dim EmailAdd As String = Regex.Match(str, "<[^>]*").Value.Replace("<", "")
                     Dim sendTo As New System.Net.Mail.MailAddress(EmailAdd, EmailName)
                     .To.Add(sendTo)
-                Else
+                ElseIf str.Trim <> "" Then
                     .To.Add(str.Trim)
                 End If
             Next
@@ -173,18 +180,19 @@ Public Class MailHelper
             ' Matches come from the body as passed in. Replacements below change .Body but not
             ' this list.
             For Each M As Match In Regex.Matches(.Body, "<img[^>]+", RegexOptions.IgnoreCase)
-                ' Only double-quoted src values match. The value keeps the opening quote and lacks
-                ' the closing one.
-                Dim srcPath As String = Regex.Match(M.Value, "src=(" & Chr(34) & ")[^" & Chr(34) & "]+", RegexOptions.IgnoreCase).Value
+                ' Double-quoted, single-quoted and unquoted src values match. A quoted value keeps
+                ' its opening quote and lacks the closing one. A tag without a src value is skipped.
+                Dim srcPath As String = Regex.Match(M.Value, "src=(" & Chr(34) & "[^" & Chr(34) & "]+|'[^']+|[^\s'" & Chr(34) & "]+)", RegexOptions.IgnoreCase).Value
+                If srcPath = "" Then Continue For
                 ' For example, src="img/a.png gives img/a.png after dropping "src=" and the quote.
-                Dim filepath As String = srcPath.Substring(4).Replace(Chr(34), "")
+                Dim filepath As String = srcPath.Substring(4).TrimStart(Chr(34), "'"c)
 
                 ' Once an earlier tag's path has been replaced with its cid, a repeated path is no
                 ' longer in .Body, so each image is embedded once.
                 If .Body.IndexOf(filepath) > -1 Then
                     Dim ImgPath As String = ""
                     Dim linkImage As System.Net.Mail.LinkedResource = Nothing
-                    If filepath.ToLower.StartsWith("http://") Then
+                    If filepath.ToLower.StartsWith("http://") OrElse filepath.ToLower.StartsWith("https://") Then
                         ' Get Image from URL. This will raise an Error if the the image was not found
                         Dim request As System.Net.WebRequest = System.Net.WebRequest.Create(filepath)
                         Dim response As System.Net.HttpWebResponse = CType(request.GetResponse(), System.Net.HttpWebResponse)
@@ -192,6 +200,7 @@ Public Class MailHelper
                         ' which a response stream does not support.
                         Dim input As New MemoryStream()
                         response.GetResponseStream().CopyTo(input)
+                        response.Close()
                         input.Position = 0
                         ' Convert it to a LinkedResource which will be used from the
                         ' EMail template to display the image
@@ -208,7 +217,7 @@ Public Class MailHelper
                         ' A missing file leaves linkImage Nothing, so the src stays unchanged and
                         ' no id number is used.
                         If System.IO.File.Exists(ImgPath) Then
-                            Dim imageFS As System.IO.FileStream = System.IO.File.Open(ImgPath, System.IO.FileMode.Open)
+                            Dim imageFS As System.IO.FileStream = System.IO.File.OpenRead(ImgPath)
                             ' Put it in a LinkedResource
                             linkImage = New LinkedResource(imageFS)
                         End If
@@ -249,13 +258,17 @@ Public Class MailHelper
                 Next
             End If
         End With
-        SmtpMail.Send(mailObj)
-
-        ' The image streams are read during Send, so they are closed only afterwards.
-        For i = 0 To ResoucesList.Count - 1 Step 1
-            Dim LinkedImag As LinkedResource = CType(ResoucesList(i), LinkedResource)
-            LinkedImag.ContentStream.Close()
-        Next
+        Try
+            SmtpMail.Send(mailObj)
+        Finally
+            ' The image streams are read during Send, so they are closed only afterwards, also
+            ' when Send fails.
+            For i = 0 To ResoucesList.Count - 1 Step 1
+                Dim LinkedImag As LinkedResource = CType(ResoucesList(i), LinkedResource)
+                LinkedImag.ContentStream.Close()
+            Next
+            mailObj.Attachments.Dispose()
+        End Try
     End Sub
 #End Region
 

@@ -11,21 +11,19 @@ Public Class WebMailHelper
     Dim SmtpServerName As String
     ''' <param name="smtpServer">SMTP Server</param>
     Public Sub New(ByVal smtpServer As String)
-        ' SmtpServer is shared, so the last helper constructed sets the server for every send in
-        ' the process.
-        System.Web.Mail.SmtpMail.SmtpServer = smtpServer
+        ' SmtpServer is shared by the process, so each send sets it to this helper's server.
+        SmtpServerName = smtpServer
     End Sub
 
     ''' <param name="smtpServer">SMTP Server</param>
     ''' <param name="sendusername">寄信人的使用者帳號</param>
     ''' <param name="sendpassword">寄信人的密碼</param>
     Public Sub New(ByVal smtpServer As String, ByVal sendusername As String, ByVal sendpassword As String)
-        ' These CDO fields turn on basic SMTP authentication for this message object only. The
-        ' server name is still the shared one.
+        ' These CDO fields turn on basic SMTP authentication for this message object only.
         mailObj.Fields.Add("http://schemas.microsoft.com/cdo/configuration/smtpauthenticate", "1") '加入系統欄位
         mailObj.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendusername", sendusername) '傳送者帳號
         mailObj.Fields.Add("http://schemas.microsoft.com/cdo/configuration/sendpassword", sendpassword) '密碼
-        System.Web.Mail.SmtpMail.SmtpServer = smtpServer
+        SmtpServerName = smtpServer
     End Sub
 #End Region
 
@@ -77,9 +75,11 @@ Public Class WebMailHelper
             .BodyFormat = BodyFormat
             .Priority = mailPriority
             ' Cc and Bcc are set only when an "@" appears after the first character, so the
-            ' default "" leaves them unset.
-            If Cc.IndexOf("@") > 0 Then .Cc = Cc
-            If Bcc.IndexOf("@") > 0 Then .Bcc = Bcc
+            ' default "" leaves them unset. The message is reused, so an earlier send's Cc, Bcc
+            ' and attachments are cleared first.
+            .Cc = If(Cc.IndexOf("@") > 0, Cc, Nothing)
+            .Bcc = If(Bcc.IndexOf("@") > 0, Bcc, Nothing)
+            .Attachments.Clear()
             If MailAttachment IsNot Nothing Then
                 For Each o In MailAttachment
                     If o IsNot Nothing Then .Attachments.Add(o)
@@ -87,6 +87,7 @@ Public Class WebMailHelper
             End If
         End With
 
+        System.Web.Mail.SmtpMail.SmtpServer = SmtpServerName
         System.Web.Mail.SmtpMail.Send(mailObj)
     End Sub
 
