@@ -32,7 +32,7 @@ Public MustInherit Class RainbowCartAdminBaseForm
         ' An empty Session("Admin") means not logged in. The referer is passed on so that login
         ' can send the user back.
         If (IsAdmin = False And HttpContext.Current.Session("Admin") = "") Then
-            HttpContext.Current.Response.Redirect("admin_login.aspx?returnUrl=" & HTTP_REFERER)
+            HttpContext.Current.Response.Redirect("admin_login.aspx?returnUrl=" & HttpUtility.UrlEncode(HTTP_REFERER))
         End If
 
 		CheckSecurity()

@@ -170,6 +170,7 @@ Public Class RainbowCartCore
 
        If iStart > 0 Then
            iEnd = InStr(iStart, str, "}")
+           If iEnd = 0 Then Return ""
 
            arrChars(1) = InStr(iStart, str, " ")
            arrChars(2) = InStr(iStart, str, ";")
@@ -261,11 +262,11 @@ Public Class RainbowCartCore
 
        Dim i
        sResult = "<table border=1>"
-       For i = 1 To UBound(colDB)
-           sResult = sResult & "<tr><td><pre>" & ToHTML(colDB(i)) & "</pre></td></tr>"
+       For Each i In colDB
+           sResult = sResult & "<tr><td><pre>" & ToHTML(i) & "</pre></td></tr>"
        Next
-       For i = 1 To UBound(colPB)
-           sResult = sResult & "<tr><td><pre>" & ToHTML(colPB(i)) & "</pre></td></tr>"
+       For Each i In colPB
+           sResult = sResult & "<tr><td><pre>" & ToHTML(i) & "</pre></td></tr>"
        Next
        sResult = sResult & "</table>"
        PrintAll = sResult
@@ -290,7 +291,12 @@ Public Class RainbowCartCore
        If cn.State = ConnectionState.Closed Then
            cn.Open()
        End If
-       Return cmd.ExecuteReader(CommandBehavior.CloseConnection)
+       Try
+           Return cmd.ExecuteReader(CommandBehavior.CloseConnection)
+       Catch ex As Exception
+           cn.Close()
+           Throw
+       End Try
    End Function
    Public Function ExecuteReader(ByVal sql As String, ByVal parm As ArrayList) As OleDbDataReader
        Dim cn As OleDbConnection = New OleDbConnection(strConn)
@@ -303,7 +309,12 @@ Public Class RainbowCartCore
        If cn.State = ConnectionState.Closed Then
            cn.Open()
        End If
-       Return cmd.ExecuteReader(CommandBehavior.CloseConnection)
+       Try
+           Return cmd.ExecuteReader(CommandBehavior.CloseConnection)
+       Catch ex As Exception
+           cn.Close()
+           Throw
+       End Try
    End Function
 
    Public Function ExecuteNonQuery(ByVal sql As String) As Integer
@@ -359,7 +370,7 @@ Public Class RainbowCartCore
        Try
            retVal = cmd.ExecuteNonQuery()
        Catch ex As Exception
-
+           Throw ' the caller rolls its transaction back
        End Try
        Threading.Thread.Sleep(1000)
        Return retVal
@@ -594,18 +605,21 @@ Public Class RainbowCartCore
    Public Sub sendemails(ByVal email_sql, ByVal email_from, ByVal email_subject, ByVal email_body)
        Dim dr As OleDbDataReader
        dr = ExecuteReader(email_sql)
+       Try
        While dr.Read()
            Dim smail
            smail = CreateObject("CDONTS.NewMail")
            smail.From = email_from
-           smail.To = GetValue(dr, 0)
+           smail.To = dr(0).ToString()
            smail.Subject = email_subject
            smail.Body = email_body
            smail.MailFormat = 0
            smail.Send()
            smail = Nothing
        End While
+       Finally
        dr.Close()
+       End Try
        dr = Nothing
    End Sub
    Public Function getConfig(ByVal key As String) As String

@@ -19,7 +19,9 @@ Public Class userlogin
         Dim password As Object = GetParam("password")
         Dim sql As String
         Dim dr As System.Data.OleDb.OleDbDataReader
-        If UCase(Request.Form("verifycode")) <> CStr(Session("verifycode")) Then
+        Dim code As String = CStr(Session("verifycode"))
+        Session.Remove("verifycode") ' a code is good for one try
+        If code = "" OrElse UCase(Request.Form("verifycode")) <> code Then
             Response.Redirect("error.aspx?error=010")
         End If
 
@@ -51,9 +53,11 @@ Public Class userlogin
                 arList.Add(New Object() {"@userid", userid})
                 ExecuteNonQuery("Update usermain set IP=@IP,LastLogin=@LastLogin Where userid=@userid", arList)
             Else
+                dr.Close()
                 Response.Redirect("error.aspx?error=004")
             End If
         Else
+            dr.Close()
             Response.Redirect("error.aspx?error=003")
         End If
         dr.Close()
@@ -66,7 +70,7 @@ Public Class userlogin
         End If
     End Sub
 
-    Private Shared Function IsLocalUrl(ByVal url As String) As Boolean
+    Friend Shared Function IsLocalUrl(ByVal url As String) As Boolean
         If url Is Nothing Then Return False
         Dim u As String = url.Trim().Replace("\", "/")
         If u.Length = 0 OrElse u.StartsWith("//") Then Return False

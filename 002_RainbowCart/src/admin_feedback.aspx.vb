@@ -44,7 +44,7 @@ Public Class admin_feedback
         iPageCount = CLng(iTotalCount / iPageSize)
         If (iPageCount * iPageSize < iTotalCount) Then iPageCount = iPageCount + 1
 
-        iCurrentPage = String.Format("0{0}", GetParam("iPage"))
+        Integer.TryParse(GetParam("iPage"), Globalization.NumberStyles.None, Nothing, iCurrentPage)
         If iCurrentPage = 0 Then iCurrentPage = 1
 
         SetVar("iTotalCount", iTotalCount)

@@ -17,7 +17,9 @@ Public Class admin_login
         SetVar("version", [String].Format("v{0}.{1}.{2}", _
         v.Major, v.Minor, v.Build))
         If Not GetParam("btnLogin") = "" Then
-			If UCase(Request.Form("verifycode")) <> CStr(Session("verifycode")) Then Response.Redirect("../error.aspx?error=010")
+			Dim code As String = CStr(Session("verifycode"))
+			Session.Remove("verifycode") ' a code is good for one try
+			If code = "" OrElse UCase(Request.Form("verifycode")) <> code Then Response.Redirect("../error.aspx?error=010")
             Dim sql As String = "Select top 1 * from Admin Where username=" & ToSQL(GetParam("username"), "Text")
             Dim draAdmin As OleDbDataReader = ExecuteReader(sql)
             If draAdmin.Read Then

@@ -141,6 +141,7 @@ Public Class admin_prod_manage_add
               "values(@ProdName,@Model,@PriceOrigin,@PriceList,@LarCode,@MidCode,@ProdDisc,@ImgPrev,@ImgFull,@FileOther,@Quantity,@MemoSpec,@Remark,@tejia,@Marquee,@Online,@ProdId)"
 
         End If
+        dr.Close()
         objConn = New OleDbConnection(strConn)
 
         If objConn.State = ConnectionState.Closed Then
@@ -154,10 +155,12 @@ Public Class admin_prod_manage_add
         Catch ex As Exception
             Response.Write(" 操作商品列表發生錯誤！！")
             tx.Rollback()
+            objConn.Close()
             Exit Sub
         End Try
 
         tx.Commit()
+        objConn.Close()
 
     End Sub
 

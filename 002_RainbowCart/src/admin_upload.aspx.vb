@@ -63,7 +63,7 @@ Public Class upload
             Response.Write("<script language=JavaScript>")
 
             Response.Write("function inserttext(){")
-            Response.Write("self.opener.prodtable." & frmname & ".value =""" & appdir & uppath & "/" & newFileNmae & """;")   '賦值
+            Response.Write("self.opener.prodtable[""" & HttpUtility.JavaScriptStringEncode(frmname) & """].value =""" & HttpUtility.JavaScriptStringEncode(appdir & uppath & "/" & newFileNmae) & """;")   '賦值
             Response.Write("}")
             Response.Write("inserttext();")
 

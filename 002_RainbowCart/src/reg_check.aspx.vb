@@ -175,12 +175,13 @@ Public Class reg_check
         Catch ex As Exception
             Response.Write(" 操作訂單列表發生錯誤！！")
             trans.Rollback()
+            conn.Close()
             rs2.Close()
             rs2 = Nothing
             Exit Sub
         End Try
 
-        Dim iTotal = 0, sndbody As New StringBuilder("<table width=""65%"" border=""1"" cellpadding=""2"" cellspacing=""0"" style=""border-color=#6699CC;font-size: 0.85em;""><tr><td>")
+        Dim iTotal As Decimal = 0, sndbody As New StringBuilder("<table width=""65%"" border=""1"" cellpadding=""2"" cellspacing=""0"" style=""border-color=#6699CC;font-size: 0.85em;""><tr><td>")
         sndbody.Append("<table width=""100%"" border=""0"" cellspacing=""1"" cellpadding=""5"" style=""font-family: Arial,Helvetica, sans-serif"">")
         sndbody.Append("<tr bgcolor=""#0099CC""><td width=""16%"" align=""center""><font color=""#FFFFFF"">產品編號</font></td>" _
             & "<td width=""26%""><font color=""#FFFFFF"">產品名稱</font></td>" _
@@ -192,7 +193,7 @@ Public Class reg_check
         Dim iCount As Integer = 0
         While rs2.Read
             Dim anvar = "Q_" & CStr(rs2("ProdId"))
-            Dim iQuatity = CInt(Request(anvar))
+            Dim iQuatity = CInt(Val(Request(anvar)))
             If iQuatity <= 0 Then
                 iQuatity = CInt(Session(anvar))
                 If iQuatity <= 0 Then iQuatity = 1
@@ -244,17 +245,19 @@ Public Class reg_check
             Catch ex As Exception
                 Response.Write(" 操作訂單詳細訊息表發生錯誤！！")
                 trans.Rollback()
+                conn.Close()
                 rs2.Close()
                 rs2 = Nothing
                 Exit Sub
             End Try
         End While
-        Dim thisdisk As Integer = (iTotal * (10 - userkk)) / 10
+        Dim thisdisk As Decimal = (iTotal * (10 - userkk)) / 10
         sndbody.AppendFormat("<TR><TD>&nbsp;</TD><TD>&nbsp;</TD><TD>&nbsp;</TD><TD>&nbsp;</TD><td align=""right"" bgcolor=""#76B5D3""><font color=""#FFFFFF"">運費 :</font></td><td align=""right""><font color=""#666666"">{0} </font></td></TR>", fei)
         sndbody.AppendFormat("<TR><TD>&nbsp;</TD><TD>&nbsp;</TD><TD>&nbsp;</TD><TD>&nbsp;</TD><td align=""right"" bgcolor=""#76B5D3""><font color=""#FFFFFF"">折扣 :</font></td><td align=""right""><font color=""#666666"">{0}</font></td></TR>", thisdisk)
         sndbody.AppendFormat("<TR><TD>&nbsp;</TD><TD>&nbsp;</TD><TD>&nbsp;</TD><TD>&nbsp;</TD><td align=""right"" bgcolor=""#76B5D3""><font color=""#FFFFFF"">總計 :</font></td><td align=""right""><font color=""#CC0000"">{0}</font></td></TR>", (iTotal + fei - thisdisk))
         sndbody.Append("</table></td></tr></table>")
         trans.Commit()
+        conn.Close()
         rs2.Close()
         rs2 = Nothing
         Session("ProductList") = ""
@@ -365,7 +368,7 @@ Public Class reg_check
             iCount = 0
             While rs.Read
                 Dim anvar = "Q_" & CStr(rs("ProdId"))
-                Dim iQuatity = CInt(Request(anvar))
+                Dim iQuatity = CInt(Val(Request(anvar)))
                 If iQuatity <= 0 Then
                     iQuatity = CInt(Session(anvar))
                     If iQuatity <= 0 Then iQuatity = 1

@@ -73,7 +73,7 @@ Public Class reg_preview
             While dr.Read
 
                 Dim ProdId = "Q_" & CStr(dr("ProdId"))
-                Dim Counter = CInt(Request(ProdId))
+                Dim Counter = CInt(Val(Request(ProdId)))
                 If Counter <= 0 Then
                     Counter = CInt(Session(ProdId))
                     If Counter <= 0 Then Counter = 1

@@ -25,7 +25,7 @@ Public Class shoppingcart
             Response.Redirect("payment.aspx")
         End If
 
-        If GetParam("ReturnUrl") <> "" Then
+        If GetParam("ReturnUrl") <> "" AndAlso userlogin.IsLocalUrl(GetParam("ReturnUrl")) Then
             Response.Redirect(GetParam("ReturnUrl"))
         End If
     End Sub
@@ -98,7 +98,7 @@ Public Class shoppingcart
             Dim DispTotalSubSum, DispTotalDisSubSum
             Dim ShoppingCartIndex, ShoppingCartProdId, ShoppingCartProdName, ShoppingCartModel, ShoppingCartBrandName, ShoppingCartPriceList, ShoppingCartOnSale, ShoppingCartProdDesc, ShoppingCartImageFileSmall
             QFieldName = "Q_" & CStr(rsData("ProdId"))
-            Quatity = CInt(Request(QFieldName))
+            Quatity = CInt(Val(Request(QFieldName)))
             If Quatity <= 0 Then
                 Quatity = CInt(Session(QFieldName))
                 If Quatity <= 0 Then

@@ -3,7 +3,9 @@ Public Class siteforum
     Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         If Request("send") = "ok" Then
-            If UCase(Request.Form("verifycode")) <> CStr(Session("verifycode")) Then
+            Dim code As String = CStr(Session("verifycode"))
+            Session.Remove("verifycode") ' a code is good for one try
+            If code = "" OrElse UCase(Request.Form("verifycode")) <> code Then
                 messagebox("驗證碼錯誤!!")
             Else
                 Main_Add()

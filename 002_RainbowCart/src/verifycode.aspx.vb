@@ -14,7 +14,7 @@ Public Class verifycode
 
         Response.Expires = -1
         Response.AddHeader("Pragma", "no-cache")
-        Response.AddHeader("cache-ctrol", "no-cache")
+        Response.AddHeader("Cache-Control", "no-cache")
 
         Response.ContentType = "Image/BMP"
 

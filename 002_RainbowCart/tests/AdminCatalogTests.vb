@@ -40,6 +40,10 @@ Public Class AdminCatalogTests
     <Fact>
     Public Sub ProductIsAddedEditedFoundTakenOfflineAndDeleted()
         Dim b As Browser = shop.NewAdmin()
+        ' A price that is no number is refused, and the page says so.
+        Dim noPrice() As String = ProductFields("萬年鋼筆", "1")
+        noPrice(9) = ""
+        Assert.Contains("操作商品列表發生錯誤", b.Post("admin/admin_prod_manage_add.aspx", noPrice.Concat({"btnAdd", "新增"}).ToArray()))
         b.Post("admin/admin_prod_manage_add.aspx", ProductFields("萬年鋼筆", "1").Concat({"btnAdd", "新增"}).ToArray())
         Dim num As String = shop.Scalar("select ProdNum from ProdMain where ProdId='PM01'").ToString()
         Assert.Contains("萬年鋼筆", b.Get("newgoods.aspx"))
@@ -83,7 +87,7 @@ Public Class AdminCatalogTests
 
         Dim page As String = b.PostFile(url, "file1", "photo.gif", gif, Browser.HiddenFields(b.Get(url)).Concat({"btnUpload", "上傳"}).ToArray())
         Assert.Contains("<IMG SRC=../pic/prev/UP01.gif>", page)
-        Assert.Contains("prodtable.ImgPrev.value =""pic/prev/UP01.gif""", page)
+        Assert.Contains("prodtable[""ImgPrev""].value =""pic/prev/UP01.gif""", page)
         Assert.Equal(gif, File.ReadAllBytes(Path.Combine(shop.WebRoot, "pic", "prev", "UP01.gif")))
 
         page = b.PostFile(url, "file1", "notes.txt", gif, Browser.HiddenFields(b.Get(url)).Concat({"btnUpload", "上傳"}).ToArray())
@@ -111,7 +115,10 @@ Public Class AdminCatalogTests
 
         Dim b As Browser = shop.NewAdmin()
         Assert.Contains(orderNum, b.Get("admin/admin_order.aspx"))
+        shop.Exec("insert into OrderList(OrderNum) values('OD-OTHER')")
         Assert.Contains(orderNum, b.Post("admin/admin_order.aspx", "OrderNum", orderNum, "Status", "1", "btnSearch", "搜尋"))
+        ' A page link keeps the search, in the count too.
+        Assert.Contains("共 1 筆", b.Get("admin/admin_order.aspx?iPage=1"))
         Assert.Contains("沒有符合的訂單", b.Post("admin/admin_order.aspx", "OrderNum", "no-such", "btnSearch", "搜尋"))
 
         Dim edit As String = "admin/admin_order_edit.aspx?OrderNum=" & orderNum

@@ -20,10 +20,11 @@ Public Class AdminContentTests
         shop.Exec("insert into Kou(UserType, UserKou) values('八折會員', 8)")
         shop.Exec("insert into ProdMain(ProdId, ProdName, PriceList, Online) values('GRADE1', '等級測試商品', 1000, 1)")
         Dim num As Long = AddMember("grade01", "grade01@example.com", "0")
-        shop.NewAdmin().Post("admin/admin_client_detail.aspx?Usernum=" & num, "UserType", "八折會員", "UserName", "grade01", "UserPassword", "pw",
+        Dim detail As String = shop.NewAdmin().Post("admin/admin_client_detail.aspx?Usernum=" & num, "UserType", "八折會員", "UserName", "grade01", "UserPassword", "pw",
                      "UserMail", "grade01@example.com", "ZipCode", "", "Address", "", "CompPhone", "", "Sex", "1", "Birthday", "",
                      "WantMessage", "0", "Memo", "", "Status", "正常", "send", "送出")
         Assert.Equal(8.0, CDbl(shop.Scalar("select UserKou from UserMain where UserNum=?", num)))
+        Assert.Single(Regex.Matches(detail, "<option value=""八折會員""").Cast(Of Match)())
         Dim member As Browser = shop.NewBrowser()
         member.SignIn("grade01", "pw")
         Dim cart As String = member.Get("addorder.aspx?ProdId=GRADE1")
@@ -34,8 +35,14 @@ Public Class AdminContentTests
     <Fact>
     Public Sub DeletedMemberCannotSignIn()
         Dim num As Long = AddMember("gone01", "gone01@example.com", "0")
-        Dim list As String = shop.NewAdmin().Post("admin/admin_client.aspx", "usernum", CStr(num), "btnDelete", "刪除")
+        AddMember("stay01", "stay01@example.com", "0")
+        Dim admin As Browser = shop.NewAdmin()
+        Dim list As String = admin.Post("admin/admin_client.aspx", "usernum", CStr(num), "btnDelete", "刪除")
         Assert.DoesNotContain(">gone01<", list)
+        ' The count leaves deleted members out, and a page link keeps the search.
+        Assert.Contains("共 " & shop.Scalar("select count(*) from UserMain where Status<>'刪除'").ToString() & " 筆", list)
+        admin.Post("admin/admin_client.aspx", "men", "gone01", "btnSearch", "搜尋")
+        Assert.Contains("共 0 筆", admin.Get("admin/admin_client.aspx?iPage=1"))
         Assert.Equal("刪除", shop.Scalar("select Status from UserMain where UserNum=?", num))
         Dim member As Browser = shop.NewBrowser()
         member.SignIn("gone01", "pw")
@@ -148,9 +155,12 @@ Public Class AdminContentTests
         Dim b As Browser = shop.NewAdmin()
         Assert.Contains("value=""全館免運""", b.Post("admin/admin_ad_add.aspx", "Content", "全館免運", "Url", "http://example.com/", "target", "_blank", "btnAdd", "新增"))
         Dim id As String = CStr(shop.Scalar("select MarNum from Marquee where Content='全館免運'"))
+        b.Post("admin/admin_ad_add.aspx", "Content", "新品上市", "Url", "http://example.com/new", "target", "_blank", "btnAdd", "新增")
         Dim page As String = b.Post("admin/admin_ad.aspx", "id", id, "Content", "免運到月底", "Url", "http://example.com/", "target", "_self", "btnUpdate", "修改")
         Assert.Contains("value=""免運到月底""", page)
         Assert.Equal("_self", shop.Scalar("select target from Marquee where MarNum=?", CLng(id)))
+        ' Each row's list selects that row's own target only.
+        Assert.Equal(2, Regex.Matches(page, " selected>").Count)
         Assert.DoesNotContain("免運到月底", b.Post("admin/admin_ad.aspx", "id", id, "btnDelete", "刪除"))
     End Sub
 End Class

@@ -16,6 +16,15 @@ Public Class AdminTests
         Dim other As Browser = shop.NewBrowser()
         Assert.Contains("帳號/密碼 錯誤!!", other.AdminSignIn("admin", "wrong"))
         Assert.Contains("admin_login.aspx", other.LastUrl)
+
+        ' A session that never loaded a code has none to match an empty field, and a code is good for one try.
+        Dim fresh As Browser = shop.NewBrowser()
+        fresh.Post("admin/admin_login.aspx", "username", "admin", "password", "admin", "verifycode", "", "btnLogin", "登入")
+        Assert.Contains("error=010", fresh.LastUrl)
+        Dim code As String = fresh.ReadVerifyCode()
+        fresh.Post("admin/admin_login.aspx", "username", "admin", "password", "wrong", "verifycode", code, "btnLogin", "登入")
+        fresh.Post("admin/admin_login.aspx", "username", "admin", "password", "admin", "verifycode", code, "btnLogin", "登入")
+        Assert.Contains("error=010", fresh.LastUrl)
     End Sub
 
     <Fact>

@@ -35,6 +35,12 @@ Public Class CartTests
         Assert.DoesNotContain("name=""Q_CT2""", page)
         Assert.Contains("合計</td><td align=""right"">300<", page)
         Assert.Contains("折扣後金額</td><td align=""right"">240<", page)
+        ' An emptied quantity field keeps the quantity; only a return address on this site is followed.
+        Assert.Contains("name=""Q_CT1"" value=""3""", b.Post("ShoppingCart.aspx", "ProductList", "CT1", "Q_CT1", ""))
+        b.Post("ShoppingCart.aspx", "ReturnUrl", "http://127.0.0.2:9/")
+        Assert.EndsWith("ShoppingCart.aspx", b.LastUrl)
+        b.Post("ShoppingCart.aspx", "ReturnUrl", "newgoods.aspx")
+        Assert.EndsWith("newgoods.aspx", b.LastUrl)
 
         b.Post("ShoppingCart.aspx", "ProductList", "CT1", "payment", "結帳櫃台")
         Assert.EndsWith("payment.aspx", b.LastUrl)
@@ -67,6 +73,7 @@ Public Class CartTests
         Assert.Contains("<td align=""right"">3</td>", page)
         Assert.Contains("ATM轉帳", page)
         Assert.Contains("郵寄", page)
+        Assert.Contains("<td align=""right"">3</td>", b.Post("payment.aspx", "Q_CK2", "abc"))
 
         Dim fields() As String = {"Paydefault", payId, "CarriageType", carriageId, "UserName", "張買家", "Sex", "1",
                                   "UserMail", "buyer-ck@example.com", "RecUserName", "張收貨", "RecAddress", "高雄市"}

@@ -24,6 +24,15 @@ Public Class MemberTests
         Assert.Contains("error=004", b.LastUrl)
         Assert.Contains("帳號或密碼錯誤", page)
 
+        ' A session that never loaded a code has none to match an empty field, and a code is good for one try.
+        Dim fresh As Browser = shop.NewBrowser()
+        fresh.Post("UserLogin.aspx", "userid", "mem01", "password", "pw01", "verifycode", "", "UserLogin", "True")
+        Assert.Contains("error=010", fresh.LastUrl)
+        Dim code As String = fresh.ReadVerifyCode()
+        fresh.Post("UserLogin.aspx", "userid", "mem01", "password", "wrong", "verifycode", code, "UserLogin", "True")
+        fresh.Post("UserLogin.aspx", "userid", "mem01", "password", "pw01", "verifycode", code, "UserLogin", "True")
+        Assert.Contains("error=010", fresh.LastUrl)
+
         page = b.Post("UserLogin.aspx", "userid", "mem01", "password", "pw01", "verifycode", b.ReadVerifyCode(), "UserLogin", "True", "ReturnUrl", "member.aspx")
         Assert.EndsWith("member.aspx", b.LastUrl)
         Assert.Contains("mymsg_hand.aspx", page)

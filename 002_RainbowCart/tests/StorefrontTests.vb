@@ -116,6 +116,10 @@ Public Class StorefrontTests
         Dim html As String = browser.Post("siteforum.aspx", "send", "ok", "name", "訪客乙", "email", "b@example.com", "comments", "正確留言", "online", "1", "verifycode", code)
         Assert.Contains("正確留言", html)
         Assert.Equal("1", shop.Scalar("select Online from Feedback where Comments='正確留言'"))
+        ' A code is good for one post, and a visitor who never loaded one has none to match an empty field.
+        Assert.Contains("驗證碼錯誤", browser.Post("siteforum.aspx", "send", "ok", "name", "訪客乙", "email", "b@example.com", "comments", "重送留言", "online", "1", "verifycode", code))
+        Assert.Contains("驗證碼錯誤", shop.NewBrowser().Post("siteforum.aspx", "send", "ok", "name", "訪客丙", "email", "c@example.com", "comments", "空碼留言", "online", "1", "verifycode", ""))
+        Assert.Equal(0L, shop.Scalar("select count(1) from Feedback where Comments in ('重送留言', '空碼留言')"))
     End Sub
 
     <Fact>
