@@ -5,7 +5,7 @@
 # LICENCE_PORT; NO_BUILD=1 skips the build. Stop with ./stop.sh (same RUN).
 set -e
 ROOT=$(cd "$(dirname "$0")" && pwd)
-WEBROOT=${WEBROOT:-$ROOT/002_RainbowCart/src}
+WEBROOT=${WEBROOT:-$ROOT/RainbowCart/src}
 PORT=${PORT:-8080}
 FCGI_PORT=${FCGI_PORT:-$((PORT + 1000))}
 RUN=${RUN:-$ROOT/.run}
@@ -13,7 +13,7 @@ MAIL_HOST=${MAIL_HOST:-127.0.0.1}
 LICENCE_PORT=${LICENCE_PORT:-8091}
 "$ROOT/setup.sh"
 if [ -z "$NO_BUILD" ]; then
-  dotnet build "$ROOT/002_RainbowCart/src/RainbowCart.vbproj" -nologo -v q
+  dotnet build "$ROOT/RainbowCart/src/RainbowCart.vbproj" -nologo -v q
 fi
 mkdir -p "$RUN/mail/cur" "$RUN/mail/new" "$RUN/mail/tmp" "$RUN/nginx"
 DB="$WEBROOT/App_Data/my#shop.mdb"

@@ -5,12 +5,12 @@ set -e
 ROOT=$(cd "$(dirname "$0")" && pwd)
 "$ROOT/setup.sh"
 XUNIT=~/.nuget/packages/xunit.runner.console/2.9.3/tools/net48/xunit.console.exe
-for p in 001_MailPost/tests/MailPost.Tests 002_RainbowCart/tests/RainbowCart.Tests; do
+for p in MailPost/tests/MailPost.Tests RainbowCart/tests/RainbowCart.Tests; do
   dotnet build "$ROOT/$p.vbproj" -nologo -v q
 done
 status=0
 log=$(mktemp)
-for p in 001_MailPost/tests/bin/Debug/net48/MailPost.Tests.dll 002_RainbowCart/tests/bin/Debug/net48/RainbowCart.Tests.dll; do
+for p in MailPost/tests/bin/Debug/net48/MailPost.Tests.dll RainbowCart/tests/bin/Debug/net48/RainbowCart.Tests.dll; do
   mono "$XUNIT" "$ROOT/$p" -parallel none -noshadow "$@" | tee -a "$log" || status=1
   [ "${PIPESTATUS[0]}" = 0 ] || status=1
 done

@@ -21,7 +21,7 @@ Public Class Shop
         Dim dir As String = Path.Combine(Path.GetTempPath(), "rcshop-" & Guid.NewGuid().ToString("N"))
         WebRoot = Path.Combine(dir, "www")
         run = Path.Combine(dir, "run")
-        CopyTree(Path.Combine(Root, "002_RainbowCart", "src"), WebRoot)
+        CopyTree(Path.Combine(Root, "RainbowCart", "src"), WebRoot)
         Dim port As Integer = FreePort(), licence As Integer = FreePort()
         Dim config As String = Path.Combine(WebRoot, "web.config")
         File.WriteAllText(config, File.ReadAllText(config).Replace("127.0.0.1:8091", "127.0.0.1:" & licence))
@@ -212,7 +212,7 @@ Public Class Browser
     ''' </summary>
     Public Function ReadVerifyCode() As String
         Dim bmp() As Byte = Bytes("verifycode.aspx")
-        Dim patterns = Regex.Matches(File.ReadAllText(Path.Combine(shop.Root, "002_RainbowCart", "src", "verifycode.aspx.vb")), "s\((\d+)\) = ""([01]{100})""")
+        Dim patterns = Regex.Matches(File.ReadAllText(Path.Combine(shop.Root, "RainbowCart", "src", "verifycode.aspx.vb")), "s\((\d+)\) = ""([01]{100})""")
         Dim code As String = ""
         For glyph As Integer = 0 To 3
             Dim bits As New StringBuilder()
