@@ -1,10 +1,18 @@
-Public Class default2
+Public Class _default
     Inherits RainbowCartBaseForm
 
     Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
-        InitBaseForm("portal")
-        ' The whole home page body is the stored HomePageContent setting.
-        SetVar("HomePageContent", getConfig("HomePageContent"))
+        Dim usedCustomHome As Boolean
+        Try
+            usedCustomHome = getConfig("UsedCustomHome")
+        Catch ex As Exception
+
+        End Try
+        If usedCustomHome Then
+            Response.Redirect("portal.aspx")
+        Else
+            Response.Redirect("main.aspx")
+        End If
     End Sub
 
 End Class

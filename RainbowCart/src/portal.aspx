@@ -1,1 +1,1 @@
-<%@ Page Inherits="RainbowCart.default2" %>
+<%@ Page Inherits="RainbowCart.portal" %>
