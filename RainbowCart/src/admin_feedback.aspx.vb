@@ -88,7 +88,7 @@ Public Class admin_feedback
             SetVar("FeedbackPostdate", FeedbackPostdate)
             SetVar("FeedbackIsReplay", FeedbackIsReplay)
             SetVar("FeedbackReplayDate", FeedbackReplayDate)
-            iCounter = ((iCurrentPage - 1) * 10) + iRecordCount + 1
+            iCounter = ((iCurrentPage - 1) * iPageSize) + iRecordCount + 1
             If iCounter < 10 Then
                 SetVar("iCounter", "0" & iCounter)
             Else

@@ -110,7 +110,7 @@ Public Class admin_message
             Dim iCounter
             ' Numbers rows across pages. Page 3, row i=1 gives 22, and values under 10 get a
             ' leading zero.
-            iCounter = (iPage - 1) * 10 + i + 1
+            iCounter = (iPage - 1) * iPageSize + i + 1
             If iCounter < 10 Then
                 Me.SetVar("iCounter", "0" & iCounter)
             Else

@@ -123,7 +123,7 @@ Public Class admin_news
 
             Dim iCounter
             ' Numbers rows across pages. Page 2, row i=0 gives 11.
-            iCounter = (iPage - 1) * 10 + i + 1
+            iCounter = (iPage - 1) * iPageSize + i + 1
             If iCounter < 10 Then
                 Me.SetVar("iCounter", "0" & iCounter)
             Else

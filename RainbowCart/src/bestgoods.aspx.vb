@@ -32,7 +32,7 @@ Public Class bestgoods
             prodclexp = " where " & prodclexp
         End If
 
-        fldexp = "select top 6 *" & " from ProdMain "
+        fldexp = "select top " & sizeexp & " *" & " from ProdMain "
         fldexp = fldexp & prodclexp & orderexp
 
 

@@ -43,8 +43,7 @@ Public Class onsale
             sInSQL = " where online=true and tejia='1' "
         End If
         sOrderSQL = " order by AddDate desc,ProdNum"
-        ' The literal 6 must stay equal to MaxRec, or the page size and the skip offset disagree.
-        sSQL = "select top 6 * from ProdMain "
+        sSQL = "select top " & MaxRec & " * from ProdMain "
         sSQL = sSQL & sInSQL & sOrderSQL
         rslist = ExecuteReader(sSQL)
         ' A page number past the last page also ends here.

@@ -161,7 +161,7 @@ Public Class product_content
 
         ' The most-clicked products come first, and ties go to the newest.
         order = " order by ClickTimes desc,AddDate desc"
-        sqlstr = "select top 3 * from ProdMain " & where & order
+        sqlstr = "select top " & Items & " * from ProdMain " & where & order
 
         dr = ExecuteReader(sqlstr)
         If dr.HasRows = False Then

@@ -63,7 +63,7 @@ Public Class sublist
 
         OrderBy = " order by AddDate desc,ProdNum"
 
-        sSQL = "select top 6 * from ProdMain "
+        sSQL = "select top " & PageSize & " * from ProdMain "
         sSQL = sSQL & Querystring & OrderBy
 
 
