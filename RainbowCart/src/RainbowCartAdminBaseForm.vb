@@ -37,9 +37,9 @@ Public MustInherit Class RainbowCartAdminBaseForm
 
 		CheckSecurity()
 
-        Dim AdminHeader = sAppPath & "Admin_Header." & Extension2
-        Dim AdminSubmenu = sAppPath & "Admin_Submenu." & Extension2
-        Dim AdminFooter = sAppPath & "Admin_Footer." & Extension2
+        Dim AdminHeader = sAppPath & "Admin_Header." & TemplateExtension
+        Dim AdminSubmenu = sAppPath & "Admin_Submenu." & TemplateExtension
+        Dim AdminFooter = sAppPath & "Admin_Footer." & TemplateExtension
 
         LoadTemplate(AdminHeader, "Admin_Header")
         LoadTemplate(AdminSubmenu, "Admin_Submenu")
@@ -77,7 +77,7 @@ Public MustInherit Class RainbowCartAdminBaseForm
     Public Sub LoadFreeTextBox()
         '===================================================================================
         'FreeTextBox JS 檔案
-        Dim strTemplateFileName = sAppPath & "FreeTextBox." & Extension2
+        Dim strTemplateFileName = sAppPath & "FreeTextBox." & TemplateExtension
         LoadTemplate(strTemplateFileName, "FreeTextBox")
         '===================================================================================
     End Sub

@@ -5,12 +5,12 @@
 Public Class RainbowCartBaseForm
     Inherits RainbowCartCore
     ''' <summary>
-    ''' These are built when the page object is constructed, so sAppPath and Extension2 must already
+    ''' These are built when the page object is constructed, so sAppPath and TemplateExtension must already
     ''' be usable then.
     ''' </summary>
-    Private sHeaderFileName As String = sAppPath & "Header." & Extension2
-    Private sFooterFileName As String = sAppPath & "Footer." & Extension2
-    Private sLeftMenuFileName As String = sAppPath & "LeftMenu." & Extension2
+    Private sHeaderFileName As String = sAppPath & "Header." & TemplateExtension
+    Private sFooterFileName As String = sAppPath & "Footer." & TemplateExtension
+    Private sLeftMenuFileName As String = sAppPath & "LeftMenu." & TemplateExtension
 
     '預設樣板
     Private showval
@@ -137,7 +137,7 @@ Public Class RainbowCartBaseForm
         Dim Items As Integer = 6
         Dim iCount As Integer = 0
         Dim dr As Data.OleDb.OleDbDataReader
-        Dim sqlstr As String  '查詢指0令
+        Dim sqlstr As String  '查詢指令
 
         where = " where online=true "
         Order = " order by ClickTimes desc,AddDate desc"

@@ -19,7 +19,7 @@ Public Class RainbowCartCore
    Protected strConn As Object = "Provider=Microsoft.Jet.OLEDB.4.0;Data Source=" & sDBPath & dbFolder & "\my#shop.mdb" & ";Jet OLEDB:Database Password=" & strPassword & ";User ID=" & strLogin
    Protected sAppPath As String = Left(HttpContext.Current.Request("PATH_TRANSLATED"), InStrRev(HttpContext.Current.Request("PATH_TRANSLATED"), IO.Path.DirectorySeparatorChar))
    Protected Extension As String = "aspx"
-   Protected Extension2 As String = "htm"
+   Protected TemplateExtension As String = "htm"
    Protected HTTP_REFERER As String = System.Web.HttpContext.Current.Request.ServerVariables("HTTP_REFERER")
    Protected Filename As String
    Protected RainbowCartCore_NoPermission As String = "您沒有操作這項功能的權限!!"
@@ -117,16 +117,16 @@ Public Class RainbowCartCore
 
 
        If iCounter Mod iRepeat = 0 Then
-           Parse2(sListName, sStart, "")
+           ParseWrapped(sListName, sStart, "")
        ElseIf iCounter Mod iRepeat = iRepeat - 1 Then
-           Parse2(sListName, "", sEnd)
+           ParseWrapped(sListName, "", sEnd)
        Else
            Parse(sListName, True)
        End If
 
    End Sub
 
-   Private Sub Parse2(ByVal sTplName, ByVal sStart, ByVal sEnd)
+   Private Sub ParseWrapped(ByVal sTplName, ByVal sStart, ByVal sEnd)
        If ParsedBlocks.ContainsKey(sTplName) Then
            ParsedBlocks.Item(sTplName) = ParsedBlocks.Item(sTplName) & sStart & ProceedTpl(DBlocks.Item(sTplName)) & sEnd
        Else
@@ -277,7 +277,7 @@ Public Class RainbowCartCore
        Dim sAction, sViewName, sBaseFile
        Filename = sFilename
        sFilename = Filename & "." & Extension
-       sBaseFile = Filename & "." & Extension2
+       sBaseFile = Filename & "." & TemplateExtension
        sAction = GetParam("FormAction")
        sViewName = GetParam("FormName")
        LoadTemplate(sAppPath & sBaseFile, Filename)
@@ -660,19 +660,18 @@ Public Class RainbowCartCore
    End Function
 
 
-   Function GetUserkk(ByVal estore_userid As String) As Single
+   Function GetUserDiscount(ByVal estore_userid As String) As Single
        If estore_userid = "" Then
            Return 10
        End If
-       Dim diz As String = String.Format("{0}", HttpContext.Current.Session("userkou" & estore_userid))
-       If diz = "" Then
+       Dim cachedKou As String = String.Format("{0}", HttpContext.Current.Session("userkou" & estore_userid))
+       If cachedKou = "" Then
            Dim sql As String = "Select UserKou From Kou Where UserType=" & "(Select UserType From UserMain Where UserId=" & ToSQL(estore_userid, "Text") & ")"
            Dim sKou As String = DSQLLookUp(sql)
            If sKou = "" Then
                sKou = "10"
            End If
-           Dim strKou As Single = CSng(sKou)
-           HttpContext.Current.Session("userkou" & estore_userid) = strKou
+           HttpContext.Current.Session("userkou" & estore_userid) = CSng(sKou)
        End If
        Return HttpContext.Current.Session("userkou" & estore_userid)
 

@@ -121,7 +121,7 @@ Public Class product_content
 
     Sub ShowOtherImages()
         Dim dr As Data.OleDb.OleDbDataReader
-        Dim sqlstr As String  '查詢指0令
+        Dim sqlstr As String  '查詢指令
 
         sqlstr = "Select * from FileOther Where ProdId=" & ProdId
         dr = ExecuteReader(sqlstr)
@@ -148,7 +148,7 @@ Public Class product_content
         Dim Items As Integer = 3
         Dim iCount As Integer = 0
         Dim dr As Data.OleDb.OleDbDataReader
-        Dim sqlstr As String  '查詢指0令
+        Dim sqlstr As String  '查詢指令
 
         ' The current product is excluded. Related products always share its large category, and
         ' also its middle category when OtherProdRange is true.

@@ -8,7 +8,7 @@ Imports MailPost
 
 Public Class reg_check
     Inherits RainbowCartBaseForm
-    Dim ProductList, OrderSum, userkk, Sex, CarriageCost
+    Dim ProductList, OrderSum, userDiscount, Sex, CarriageCost
 
     Protected Sub Page_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Call InitBaseForm("reg_check")
@@ -100,12 +100,12 @@ Public Class reg_check
         Dim RecUserName = GetParam("RecUserName")
         Dim RecPhone = GetParam("RecPhone")
         Dim RecTEL = GetParam("RecCompPhone")
-        Dim RevZipCode = GetParam("RecZipCode")
+        Dim RecZipCode = GetParam("RecZipCode")
         Dim RecAddress = GetParam("RecAddress")
         Dim ODNotes = GetParam("Notes")
         Dim RecTime = GetParam("RecTime")
         Dim paybackurl = GetParam("paybackurl")
-        Dim isCredit = GetParam("Gettime")
+        Dim Gettime = GetParam("Gettime")
         Dim recpei = CarriageType
         Dim fei = CarriageCost
         Dim Recmail = GetParam("Recmail")
@@ -133,7 +133,7 @@ Public Class reg_check
         params.Add(New Object() {"@pei", recpei})
         params.Add(New Object() {"@fei", fei})
         params.Add(New Object() {"@PayType", PayType})
-        params.Add(New Object() {"@thiskou", userkk})
+        params.Add(New Object() {"@thiskou", userDiscount})
         If BuyerTEL <> "" Then
             params.Add(New Object() {"@CompPhone", BuyerTEL})
             sn.Append(",@CompPhone")
@@ -142,16 +142,16 @@ Public Class reg_check
             params.Add(New Object() {"@recCompPhone", RecTEL})
             sn.Append(",@recCompPhone")
         End If
-        If isCredit <> "" Then
-            params.Add(New Object() {"@gettime", isCredit})
+        If Gettime <> "" Then
+            params.Add(New Object() {"@gettime", Gettime})
             sn.Append(",@gettime")
         End If
         If ZipCode <> "" Then
             params.Add(New Object() {"@ZipCode", ZipCode})
             sn.Append(",@ZipCode")
         End If
-        If RevZipCode <> "" Then
-            params.Add(New Object() {"@RecZipCode", RevZipCode})
+        If RecZipCode <> "" Then
+            params.Add(New Object() {"@RecZipCode", RecZipCode})
             sn.Append(",@RecZipCode")
         End If
         If RecTime <> "" Then
@@ -192,13 +192,13 @@ Public Class reg_check
 
         Dim iCount As Integer = 0
         While rs2.Read
-            Dim anvar = "Q_" & CStr(rs2("ProdId"))
-            Dim iQuatity = CInt(Val(Request(anvar)))
+            Dim QFieldName = "Q_" & CStr(rs2("ProdId"))
+            Dim iQuatity = CInt(Val(Request(QFieldName)))
             If iQuatity <= 0 Then
-                iQuatity = CInt(Session(anvar))
+                iQuatity = CInt(Session(QFieldName))
                 If iQuatity <= 0 Then iQuatity = 1
             End If
-            Session(anvar) = iQuatity
+            Session(QFieldName) = iQuatity
             '訂單詳細資料
             Dim sqlFormat2 As String = "Insert into OrderDetail(OrderNum,ProdId,ProdName,Model,ProdUnit,BuyPrice,pei,fei{0}) values(@OrderNum,@ProdId,@ProdName,@Model,@ProdUnit,@BuyPrice,@pei,@fei{1})"
             Dim params2 As New ArrayList
@@ -251,10 +251,10 @@ Public Class reg_check
                 Exit Sub
             End Try
         End While
-        Dim thisdisk As Decimal = (iTotal * (10 - userkk)) / 10
+        Dim discountAmount As Decimal = (iTotal * (10 - userDiscount)) / 10
         sndbody.AppendFormat("<TR><TD>&nbsp;</TD><TD>&nbsp;</TD><TD>&nbsp;</TD><TD>&nbsp;</TD><td align=""right"" bgcolor=""#76B5D3""><font color=""#FFFFFF"">運費 :</font></td><td align=""right""><font color=""#666666"">{0} </font></td></TR>", fei)
-        sndbody.AppendFormat("<TR><TD>&nbsp;</TD><TD>&nbsp;</TD><TD>&nbsp;</TD><TD>&nbsp;</TD><td align=""right"" bgcolor=""#76B5D3""><font color=""#FFFFFF"">折扣 :</font></td><td align=""right""><font color=""#666666"">{0}</font></td></TR>", thisdisk)
-        sndbody.AppendFormat("<TR><TD>&nbsp;</TD><TD>&nbsp;</TD><TD>&nbsp;</TD><TD>&nbsp;</TD><td align=""right"" bgcolor=""#76B5D3""><font color=""#FFFFFF"">總計 :</font></td><td align=""right""><font color=""#CC0000"">{0}</font></td></TR>", (iTotal + fei - thisdisk))
+        sndbody.AppendFormat("<TR><TD>&nbsp;</TD><TD>&nbsp;</TD><TD>&nbsp;</TD><TD>&nbsp;</TD><td align=""right"" bgcolor=""#76B5D3""><font color=""#FFFFFF"">折扣 :</font></td><td align=""right""><font color=""#666666"">{0}</font></td></TR>", discountAmount)
+        sndbody.AppendFormat("<TR><TD>&nbsp;</TD><TD>&nbsp;</TD><TD>&nbsp;</TD><TD>&nbsp;</TD><td align=""right"" bgcolor=""#76B5D3""><font color=""#FFFFFF"">總計 :</font></td><td align=""right""><font color=""#CC0000"">{0}</font></td></TR>", (iTotal + fei - discountAmount))
         sndbody.Append("</table></td></tr></table>")
         trans.Commit()
         conn.Close()
@@ -302,7 +302,7 @@ Public Class reg_check
         mailtxt = Regex.Replace(mailtxt, "{訂單明細}", chgbody)
         mailtxt = Regex.Replace(mailtxt, "{收貨人}", RecUserName)
         mailtxt = Regex.Replace(mailtxt, "{收貨人電話}", RecTEL)
-        mailtxt = Regex.Replace(mailtxt, "{收貨人地址}", String.Format("{0} {1}", RevZipCode, RecAddress))
+        mailtxt = Regex.Replace(mailtxt, "{收貨人地址}", String.Format("{0} {1}", RecZipCode, RecAddress))
         '將圖片目錄前面補上"客戶端網站"的絕對路徑，否則以客戶端讀取mail來說，圖片會出不來
         mailtxt = Regex.Replace(mailtxt, "{SiteUrl}", Request.Url.Authority)
         mailtxt = Regex.Replace(mailtxt, "{客服中心連結}", String.Format("http://{0}/my_msg.aspx", Request.Url.Authority))
@@ -362,18 +362,18 @@ Public Class reg_check
             Parse("FormShoppingCart", False)
             Exit Sub
         Else
-            userkk = GetUserkk(Session("estore_userid"))
+            userDiscount = GetUserDiscount(Session("estore_userid"))
 
             tsum = 1000
             iCount = 0
             While rs.Read
-                Dim anvar = "Q_" & CStr(rs("ProdId"))
-                Dim iQuatity = CInt(Val(Request(anvar)))
+                Dim QFieldName = "Q_" & CStr(rs("ProdId"))
+                Dim iQuatity = CInt(Val(Request(QFieldName)))
                 If iQuatity <= 0 Then
-                    iQuatity = CInt(Session(anvar))
+                    iQuatity = CInt(Session(QFieldName))
                     If iQuatity <= 0 Then iQuatity = 1
                 End If
-                Session(anvar) = iQuatity
+                Session(QFieldName) = iQuatity
                 itotal = itotal + (CSng(rs("PriceList")) * iQuatity)
 
                 Dim cpno, cpname, cpmodel, cpp
@@ -396,12 +396,12 @@ Public Class reg_check
             Dim Sum1, SumA
 
             Sum1 = FormatNumber(itotal, AppHelper.NumberDecimal)
-            SumA = FormatNumber((itotal * userkk / 10), AppHelper.NumberDecimal)
+            SumA = FormatNumber((itotal * userDiscount / 10), AppHelper.NumberDecimal)
             OrderSum = FormatNumber(SumA + CarriageCost, AppHelper.NumberDecimal)
-            If userkk = 10 Then
+            If userDiscount = 10 Then
                 SetVar("userkk", "無折扣")
             Else
-                SetVar("userkk", FormatNumber(userkk, AppHelper.DiscountDecimal)) '顯示折數
+                SetVar("userkk", FormatNumber(userDiscount, AppHelper.DiscountDecimal)) '顯示折數
             End If
             SetVar("Sum1", Sum1)
             SetVar("Sum2", SumA)

@@ -69,17 +69,17 @@ Public Class reg_preview
             Dim ShoppingCartProdId, ShoppingCartProdName, ShoppingCartPriceList, ShoppingCartQuatity As Object
             Dim ShoppingCartIndex
             Dim Sum
-            Dim userKK = GetUserkk(Session("estore_userid"))
+            Dim userDiscount = GetUserDiscount(Session("estore_userid"))
             While dr.Read
 
-                Dim ProdId = "Q_" & CStr(dr("ProdId"))
-                Dim Counter = CInt(Val(Request(ProdId)))
-                If Counter <= 0 Then
-                    Counter = CInt(Session(ProdId))
-                    If Counter <= 0 Then Counter = 1
+                Dim QFieldName = "Q_" & CStr(dr("ProdId"))
+                Dim Quantity = CInt(Val(Request(QFieldName)))
+                If Quantity <= 0 Then
+                    Quantity = CInt(Session(QFieldName))
+                    If Quantity <= 0 Then Quantity = 1
                 End If
-                Session(ProdId) = Counter
-                Sum += CSng(dr("PriceList")) * Counter
+                Session(QFieldName) = Quantity
+                Sum += CSng(dr("PriceList")) * Quantity
 
                 ShoppingCartProdId = GetValue(dr, "ProdId")
                 ShoppingCartProdName = GetValue(dr, "ProdName")
@@ -88,22 +88,22 @@ Public Class reg_preview
                 SetVar("ShoppingCartProdId", ShoppingCartProdId)
                 SetVar("ShoppingCartProdName", ShoppingCartProdName)
                 SetVar("ShoppingCartPriceList", FormatNumber(ShoppingCartPriceList, NumberDecimal))
-                SetVar("ShoppingCartQuatity", Counter)
+                SetVar("ShoppingCartQuatity", Quantity)
 
-                SetVar("ShoppingCartSubSum", FormatNumber(CSng(ShoppingCartPriceList) * Counter, NumberDecimal))
+                SetVar("ShoppingCartSubSum", FormatNumber(CSng(ShoppingCartPriceList) * Quantity, NumberDecimal))
 
                 Parse("DListShoppingCart", True)
                 ShoppingCartIndex += 1
             End While
 
-            If userKK = 10 Then
+            If userDiscount = 10 Then
                 SetVar("userkk", "無折扣")
             Else
-                SetVar("userkk", FormatNumber(userKK, DiscountDecimal))
+                SetVar("userkk", FormatNumber(userDiscount, DiscountDecimal))
             End If
             Dim Sum1 = FormatNumber(Sum, NumberDecimal)
             Dim Sum2
-            Sum2 = FormatNumber(Sum * userKK / 10, NumberDecimal)
+            Sum2 = FormatNumber(Sum * userDiscount / 10, NumberDecimal)
             SetVar("Sum1", Sum1)
             SetVar("Sum2", Sum2)
             dr.Close()

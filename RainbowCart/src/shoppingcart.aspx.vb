@@ -54,7 +54,7 @@ Public Class shoppingcart
         Dim filed_rownum, requery_or_requeryrownum, filed_rownum_others
         Dim strSQL, filter_sortColumsSQL, filter_condition
         Dim MaxSum As String, MinSum As String, Sum1 As Object, Sum2 As Object, Sort As String
-        Dim userkk, TransitParams, FormParams
+        Dim userDiscount, TransitParams, FormParams
 
         filter_sortColumsSQL = ""
         filter_condition = ""
@@ -89,7 +89,7 @@ Public Class shoppingcart
             Parse("FormShoppingCart", False)
             Exit Sub
         End If
-        userkk = GetUserkk(Session("estore_userid"))
+        userDiscount = GetUserDiscount(Session("estore_userid"))
         lShowNewsPerPage = 1000
         Index = 0
         Do While rsData.Read()
@@ -108,7 +108,7 @@ Public Class shoppingcart
             Session(QFieldName) = Quatity
             Total = Total + CSng(rsData("PriceList")) * Quatity
             Sum1 = FormatNumber(Total, AppHelper.NumberDecimal)
-            Sum2 = FormatNumber(Total * userkk / 10, AppHelper.NumberDecimal)
+            Sum2 = FormatNumber(Total * userDiscount / 10, AppHelper.NumberDecimal)
 
             ShoppingCartProdId = GetValue(rsData, "ProdId")
             ShoppingCartProdName = GetValue(rsData, "ProdName")
@@ -126,10 +126,10 @@ Public Class shoppingcart
             Index = Index + 1
         Loop
 
-        If userkk = 10 Then
+        If userDiscount = 10 Then
             SetVar("userkk", "無折扣")
         Else
-            SetVar("userkk", FormatNumber(userkk, AppHelper.DiscountDecimal))
+            SetVar("userkk", FormatNumber(userDiscount, AppHelper.DiscountDecimal))
         End If
         SetVar("Sum1", Sum1)
         SetVar("Sum2", Sum2)
