@@ -6,7 +6,7 @@ Public Class admin_client : Inherits RainbowCartAdminBaseForm
         If GetParam("btnDelete") <> "" Then
             memberdel()
         End If
-        ReBindDataGrad()
+        ReBindDataGrid()
     End Sub
     Sub memberdel()
         Dim usernumid = Replace(Request.Form("usernum"), "'", "")
@@ -19,7 +19,7 @@ Public Class admin_client : Inherits RainbowCartAdminBaseForm
         If ids.Count = 0 Then Exit Sub
         ExecuteNonQuery("Update UserMain Set Status='刪除' where usernum in (" & String.Join(",", ids.ToArray()) & ")")
     End Sub
-    Sub ReBindDataGrad()
+    Sub ReBindDataGrid()
         Dim sSearch = " Where Status <> '刪除' "
         Dim sOrderBy = " order by SignDate desc"
         Dim strSelect = ""

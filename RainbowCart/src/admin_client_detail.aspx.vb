@@ -85,11 +85,11 @@ Public Class admin_client_detail : Inherits RainbowCartAdminBaseForm
             SetVar("WantMessage" & GetValue(dr, "WantMessage"), "checked")
             SetVar("Memo", GetValue(dr, "Memo"))
 
-            Dim tmp = GetValue(dr, "Status")
+            Dim status = GetValue(dr, "Status")
             Dim sta
-            If tmp = "正常" Then
+            If status = "正常" Then
                 sta = "1"
-            ElseIf tmp = "凍結" Then
+            ElseIf status = "凍結" Then
                 sta = "0"
             End If
             SetVar("Status" & sta, "checked")

@@ -16,7 +16,7 @@ Public Class admin_order
             orderdel()
         End If
 
-        ReBindDataGrad()
+        ReBindDataGrid()
 
     End Sub
 
@@ -24,10 +24,10 @@ Public Class admin_order
     Sub orderdel()
         ' Quotes are stripped, and each comma-separated part must parse as a Long, so only numeric
         ' IDs reach the IN list. For example, "12, x,7" becomes "12,7".
-        Dim orderdeladd = Replace(Request.Form("id"), "'", "")
+        Dim postedIds = Replace(Request.Form("id"), "'", "")
 
         Dim idList As New List(Of String)
-        For Each idPart As String In Split(CStr(orderdeladd), ",")
+        For Each idPart As String In Split(CStr(postedIds), ",")
             Dim idValue As Long
             If Long.TryParse(Trim(idPart), idValue) Then idList.Add(idValue.ToString())
         Next
@@ -78,7 +78,7 @@ Public Class admin_order
     End Function
 
 
-    Sub ReBindDataGrad()
+    Sub ReBindDataGrid()
         ' Put user code to initialize the page here
 
         Dim sCondition As Object = " Where del=false "
@@ -220,21 +220,21 @@ Public Class admin_order
         If iPage = pageCount Then SetVar("NavigatorLastPage", "_")
 
         Dim strNavigator As String = ""
-        Dim strpageHead As String = ""
+        Dim strDropdown As String = ""
 
         For i As Integer = 1 To pageCount
             If i = iPage Then
                 ' The current page is plain text, and every other page is a link.
                 strNavigator = strNavigator & i & "&nbsp;&nbsp;  "
-                strpageHead = strpageHead & "<option value='" & i & "' selected>" & i
+                strDropdown = strDropdown & "<option value='" & i & "' selected>" & i
             Else
                 strNavigator = strNavigator & "<a href=""?iPage=" & i & """>" & i & "</a>　"
-                strpageHead = strpageHead & "<option value='" & i & "'>" & i
+                strDropdown = strDropdown & "<option value='" & i & "'>" & i
             End If
         Next
 
         SetVar("CurrentPage", strNavigator)
-        SetVar("DropdownCurrentPage", strpageHead)
+        SetVar("DropdownCurrentPage", strDropdown)
 
         SetVar("OrderListNoRecords", "")
 

@@ -19,7 +19,7 @@ Public Class admin_order_edit
             UpdateData(OrderNum)
         End If
 
-        ReBindDataGrad(OrderNum)
+        ReBindDataGrid(OrderNum)
 
     End Sub
 
@@ -78,7 +78,7 @@ Public Class admin_order_edit
     End Sub
 
 
-    Sub ReBindDataGrad(ByVal OrderNum)
+    Sub ReBindDataGrid(ByVal OrderNum)
         ' Put user code to initialize the page here
         SetVar("setBillNo", OrderNum)
         Dim Sql As Object = "Select * from OrderList Where OrderNum=" & ToSQL(OrderNum, "Text")
@@ -118,15 +118,15 @@ Public Class admin_order_edit
         End If
 
         Dim thiskou = GetValue(dr, "thiskou")
-        Dim statustpye = GetValue(dr, "Status")
+        Dim statusType = GetValue(dr, "Status")
         ' Status "99" hides the status form and makes the fields read-only.
-        If statustpye <> "99" Then
+        If statusType <> "99" Then
             SetVar("StatustypeNoRecords", "")
         Else
             SetVar("FormStatustype", "")
             SetVar("Readonly", "Readonly")
         End If
-        BindStatus(statustpye)
+        BindStatus(statusType)
         ' thiskou is out of 10, so 10 means no discount.
         If thiskou = 10 Then
             SetVar("userkk", "無折扣")
@@ -168,13 +168,13 @@ Public Class admin_order_edit
         dr1 = Nothing
         dSum = FormatNumber(dLastSum, AppHelper.NumberDecimal)
 
-        Dim dLastSum1 As String
+        Dim dDiscountedSum As String
 
         ' Discounted total = sum * thiskou / 10. For example, 1000 at thiskou 8.5 gives 850.
-        dLastSum1 = FormatNumber(dLastSum * thiskou / 10, AppHelper.NumberDecimal)
+        dDiscountedSum = FormatNumber(dLastSum * thiskou / 10, AppHelper.NumberDecimal)
 
         SetVar("Sum1", dSum)
-        SetVar("Sum2", dLastSum1)
+        SetVar("Sum2", dDiscountedSum)
     End Sub
 
     Public Sub BindStatus(ByVal sStatus)

@@ -21,7 +21,7 @@ Public Class admin_prod_manage
         End If
 
         ReBindLarCode()
-        ReBindDataGrad()
+        ReBindDataGrid()
     End Sub
 
     Sub ReBindLarCode()
@@ -67,7 +67,7 @@ Public Class admin_prod_manage
         Return String.Join(",", ids.ToArray())
     End Function
 
-    Sub ReBindDataGrad()
+    Sub ReBindDataGrid()
         Dim condition = " Where ProdNum is not null "
         Dim orderbystr = " order by AddDate desc,ProdNum desc,ClickTimes desc "
         Dim sql = ""

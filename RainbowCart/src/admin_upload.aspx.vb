@@ -39,13 +39,13 @@ Public Class upload
                 Exit Sub
             End If
 
-            Dim newFileNmae As String           '重命名
-            newFileNmae = ProdId & "." & filestype
+            Dim newFileName As String           '重命名
+            newFileName = ProdId & "." & filestype
 
             Dim baseDir As String = IO.Path.GetFullPath(Server.MapPath("../" & appdir))
             If Not baseDir.EndsWith(IO.Path.DirectorySeparatorChar.ToString()) Then baseDir = baseDir & IO.Path.DirectorySeparatorChar
-            Dim savePath As String = IO.Path.GetFullPath(Server.MapPath("../" & appdir & uppath & "/" & newFileNmae))
-            If Not savePath.StartsWith(baseDir, StringComparison.OrdinalIgnoreCase) OrElse IO.Path.GetFileName(savePath) <> newFileNmae Then
+            Dim savePath As String = IO.Path.GetFullPath(Server.MapPath("../" & appdir & uppath & "/" & newFileName))
+            If Not savePath.StartsWith(baseDir, StringComparison.OrdinalIgnoreCase) OrElse IO.Path.GetFileName(savePath) <> newFileName Then
                 Response.Write("<BLOCKQUOTE>參數錯誤！")
                 Response.Write("<br><br>操作失敗！<A HREF='javascript:history.go(-1)'><b>點擊返回</b></A></BLOCKQUOTE>")
                 Response.End()
@@ -55,15 +55,15 @@ Public Class upload
             file1.SaveAs(savePath) '儲存文件
             Response.Write(file1.FileName)         '顯示上傳的原文件名
             Response.Write("已成功上傳至伺服器中。<br><br>重命名後的地址是：")
-            Response.Write("<font color=red>" & appdir & uppath & "/" & newFileNmae & "</font><BR><br>預覽圖<BR>")
-            Response.Write("<IMG SRC=../" & appdir & uppath & "/" & newFileNmae & ">")      '顯示
+            Response.Write("<font color=red>" & appdir & uppath & "/" & newFileName & "</font><BR><br>預覽圖<BR>")
+            Response.Write("<IMG SRC=../" & appdir & uppath & "/" & newFileName & ">")      '顯示
 
 
             Response.Write("<br><br><INPUT class=richButton id=finish name=finish onclick='javascript:window.close();' type=submit value=上傳完畢>&nbsp;&nbsp;")    '完成按鈕
             Response.Write("<script language=JavaScript>")
 
             Response.Write("function inserttext(){")
-            Response.Write("self.opener.prodtable[""" & HttpUtility.JavaScriptStringEncode(frmname) & """].value =""" & HttpUtility.JavaScriptStringEncode(appdir & uppath & "/" & newFileNmae) & """;")   '賦值
+            Response.Write("self.opener.prodtable[""" & HttpUtility.JavaScriptStringEncode(frmname) & """].value =""" & HttpUtility.JavaScriptStringEncode(appdir & uppath & "/" & newFileName) & """;")   '賦值
             Response.Write("}")
             Response.Write("inserttext();")
 

@@ -67,7 +67,7 @@ Public Class bestgoods
                 rowpricelist = "售價未定"
             End If
             Dim rowpricecost As Object = GetValue(rs, "PriceOrigin")
-            Dim rowpriceid As Object = GetValue(rs, "ClickTimes")
+            Dim rowclicktimes As Object = GetValue(rs, "ClickTimes")
             Dim rowprodnum2 As Object = ToSQL(CStr(GetValue(rs, "ProdNum")), "Number")
             Dim rowlarcode2 As Object = ToSQL(CStr(GetValue(rs, "LarCode")), "Text")
 
@@ -83,7 +83,7 @@ Public Class bestgoods
             SetVar("ProdNewPriceList", rowpricelist)
 
             SetVar("ProdNewPriceOrigin", rowpricecost)
-            SetVar("ProdNewClickTimes", rowpriceid)
+            SetVar("ProdNewClickTimes", rowclicktimes)
 
 
             ParseList("DListProdNew", "<TR>", "</TR>", counterexp, 3)

@@ -7,7 +7,7 @@ Public Class search
         Dim Keywords = Trim(GetParam("keywords"))
         Dim sqlWhere, sqlOrderBy, sql
         Dim SearchMap
-        Dim Temp1, Temp2
+        Dim Temp1, sentParam
         Dim CurrentPage As String
         Dim DropdownCurrentPage As String
 
@@ -103,10 +103,10 @@ Public Class search
         dr.Close()
         dr = Nothing
         '6、產生分页
-        If LarCode <> "" Then Temp2 = "&LarCode=" & Server.UrlEncode(CStr(LarCode))
-        If Keywords <> "" Then Temp2 = Temp2 & "&keywords=" & Server.UrlEncode(CStr(Keywords))
-        SetVar("PrevPage", iPage - 1 & Temp2)
-        SetVar("NextPage", iPage + 1 & Temp2)
+        If LarCode <> "" Then sentParam = "&LarCode=" & Server.UrlEncode(CStr(LarCode))
+        If Keywords <> "" Then sentParam = sentParam & "&keywords=" & Server.UrlEncode(CStr(Keywords))
+        SetVar("PrevPage", iPage - 1 & sentParam)
+        SetVar("NextPage", iPage + 1 & sentParam)
         If iPage = 1 Then SetVar("NavigatorFirstPage", "_")
         If iPage = iPageCount Then SetVar("NavigatorLastPage", "_")
 
@@ -118,12 +118,12 @@ Public Class search
                 CurrentPage = CurrentPage & ind & "&nbsp;&nbsp;  "
                 DropdownCurrentPage = DropdownCurrentPage & "<option value='" & ind & "' selected>" & ind
             Else
-                CurrentPage = CurrentPage & "<a href=""?iPage=" & ind & Temp2 & """>" & ind & "</a>　"
+                CurrentPage = CurrentPage & "<a href=""?iPage=" & ind & sentParam & """>" & ind & "</a>　"
                 DropdownCurrentPage = DropdownCurrentPage & "<option value='" & ind & "'>" & ind
             End If
         Next
 
-        SetVar("sentparam", Temp2)
+        SetVar("sentparam", sentParam)
         SetVar("CurrentPage", CurrentPage)
         SetVar("DropdownCurrentPage", DropdownCurrentPage)
         SetVar("ShowSearchResultNoRecords", "")

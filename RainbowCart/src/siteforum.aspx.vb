@@ -15,7 +15,7 @@ Public Class siteforum
         InitBaseForm("siteforum")
         Dim sSQLCmd, rsData As System.Data.OleDb.OleDbDataReader
         Dim dLastModify, bBrowse, bNoRecords, Index, Total
-        Dim CurrentPage As String, DropdownCurrentPage As String, lShowNewsPerPage As Object, lCurrentPage As Integer
+        Dim CurrentPage As String, DropdownCurrentPage As String, lShowPostsPerPage As Object, lCurrentPage As Integer
         Dim lCount As Integer, lPageCount As Integer
         Dim fldID
         Dim filed_rownum, requery_or_requeryrownum, filed_rownum_others
@@ -30,18 +30,18 @@ Public Class siteforum
 		dLastModify = ""
         strSQL = ""
         bNoRecords = False
-        lShowNewsPerPage = 8
+        lShowPostsPerPage = 8
         Index = 0
 
         lCount = DLookUp("Feedback", "count(1)", "online='1' and Del=false ")
-        lPageCount = CLng(lCount / lShowNewsPerPage)
-        If lPageCount * lShowNewsPerPage < lCount Then lPageCount = lPageCount + 1
+        lPageCount = CLng(lCount / lShowPostsPerPage)
+        If lPageCount * lShowPostsPerPage < lCount Then lPageCount = lPageCount + 1
         lCurrentPage = CInt(String.Format("0{0}", GetParam("iPage")))
         If lCurrentPage = 0 Then lCurrentPage = 1
         If lCurrentPage > 1 Then
-            filter_condition = filter_condition & " And ID not in (Select top " & (lShowNewsPerPage) * (lCurrentPage - 1) & " ID From Feedback Where online='1' and Del=false " & filter_condition & filter_sortColumsSQL & ")"
+            filter_condition = filter_condition & " And ID not in (Select top " & (lShowPostsPerPage) * (lCurrentPage - 1) & " ID From Feedback Where online='1' and Del=false " & filter_condition & filter_sortColumsSQL & ")"
         End If
-        strSQL = "select top " & lShowNewsPerPage & " * from Feedback Where online='1' and Del=false "
+        strSQL = "select top " & lShowPostsPerPage & " * from Feedback Where online='1' and Del=false "
         strSQL = strSQL & filter_condition & filter_sortColumsSQL
         rsData = ExecuteReader(strSQL)
 
@@ -55,7 +55,7 @@ Public Class siteforum
             Parse("FormSiteforum", False)
             Exit Sub
         End If
-		Do While rsData.Read() And Index < lShowNewsPerPage
+		Do While rsData.Read() And Index < lShowPostsPerPage
             Dim SiteforumId, SiteforumUserId, SiteforumUserName, SiteforumUserMail, SiteforumComments, SiteforumPostdate, SiteforumReplay, SiteforumReplayDate, SiteforumReplayer, SiteforumOnline, SiteforumIP
             SiteforumId = GetValue(rsData, "ID")
             SiteforumUserId = GetValue(rsData, "UserId")

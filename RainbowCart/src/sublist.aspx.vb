@@ -4,7 +4,7 @@ Public Class sublist
         InitBaseForm("sublist")
         Dim Querystring, QueryMidTopic, QueryLarTopic
         Dim sSQL, PageSize
-        Dim MyPage, PageCount As Integer
+        Dim PageCount, RowCount As Integer
         Dim PageNumer As Integer, DropdownCurrentPage As String
         Dim dr As System.Data.OleDb.OleDbDataReader, SortField, OrderBy
         Dim PriceOriginal, ClickTimes, ProdID, subsLarCode
@@ -41,11 +41,11 @@ Public Class sublist
 
         PageN = 0
 
-        PageCount = DLookUp("ProdMain", "count(1)", "online=true " & QueryLarTopic & QueryMidTopic)
+        RowCount = DLookUp("ProdMain", "count(1)", "online=true " & QueryLarTopic & QueryMidTopic)
 
-        MyPage = CLng(PageCount / PageSize)
-        If MyPage * PageSize < PageCount Then
-            MyPage = MyPage + 1
+        PageCount = CLng(RowCount / PageSize)
+        If PageCount * PageSize < RowCount Then
+            PageCount = PageCount + 1
         End If
 
         PageNumer = String.Format("0{0}", GetParam("iPage"))
@@ -82,7 +82,7 @@ Public Class sublist
         PageN = 0
 
         Do While dr.Read And PageN < PageSize
-            Dim ICODE, ImgPrev, ImgPrevWidth, ImgPrevHeight, ProdName, ProdDisc, MemoSpec, PriceList
+            Dim ProdNum, ImgPrev, ImgPrevWidth, ImgPrevHeight, ProdName, ProdDisc, MemoSpec, PriceList
 
 
             ProdID = GetValue(dr, "ProdId")
@@ -106,7 +106,7 @@ Public Class sublist
 
             PriceOriginal = GetValue(dr, "PriceOrigin")
             ClickTimes = GetValue(dr, "ClickTimes")
-            ICODE = ToSQL(GetValue(dr, "ProdNum"), "Number")
+            ProdNum = ToSQL(GetValue(dr, "ProdNum"), "Number")
             subsLarCode = ToSQL(GetValue(dr, "LarCode"), "Text")
 
             SetVar("ProdNewIndex", PageN)
@@ -136,7 +136,7 @@ Public Class sublist
             SetVar("NavigatorFirstPage", "_")
         End If
 
-        If PageNumer = MyPage Then
+        If PageNumer = PageCount Then
             SetVar("NavigatorLastPage", "_")
         End If
 
@@ -145,7 +145,7 @@ Public Class sublist
         CurrentPage = ""
         DropdownCurrentPage = ""
 
-        For k = 1 To MyPage
+        For k = 1 To PageCount
 
             If k = PageNumer Then
                 CurrentPage = CurrentPage & CStr(k) & "&nbsp;&nbsp;  "
