@@ -66,7 +66,7 @@ Public MustInherit Class RainbowCartAdminBaseForm
     End Sub
 
     Private Function RefererBackUrl() As String
-        Dim url As String = CStr(HTTP_REFERER)
+        Dim url As String = HTTP_REFERER
         If String.IsNullOrEmpty(url) Then Return ""
         Dim u As Uri = Nothing
         ' An absolute referer with any scheme other than http or https gives an empty back URL.

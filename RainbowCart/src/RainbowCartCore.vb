@@ -89,7 +89,6 @@ Public Class RainbowCartCore
    End Sub
    Public Function GetVar(ByVal sName)
        GetVar = DBlocks.Item(sName)
-       Return GetVar
    End Function
 
    Public Sub SetVar(ByVal sName, ByVal sValue)
@@ -137,7 +136,6 @@ Public Class RainbowCartCore
 
    Public Function PrintVar(ByVal sName)
        PrintVar = ParsedBlocks.Item(sName)
-       Return PrintVar
    End Function
 
    Public Function ProceedTpl(ByVal sTpl)
@@ -158,7 +156,6 @@ Public Class RainbowCartCore
 
 
        ProceedTpl = sResult
-       Return ProceedTpl
 
    End Function
 
@@ -198,7 +195,6 @@ Public Class RainbowCartCore
        End If
 
        getNextPattern = sResult
-       Return getNextPattern
    End Function
 
    Public Function getBlock(ByVal sTemplate, ByVal sName)
@@ -213,7 +209,6 @@ Public Class RainbowCartCore
            getBlock = ""
        End If
 
-       Return getBlock
    End Function
 
    Public Function replaceBlock(ByVal sTemplate, ByVal sName)
@@ -227,7 +222,6 @@ Public Class RainbowCartCore
            replaceBlock = sTemplate
        End If
 
-       Return replaceBlock
    End Function
 
    Public Function NextDBlockName(ByVal sTemplateName)
@@ -252,7 +246,6 @@ Public Class RainbowCartCore
            NextDBlockName = ""
        End If
 
-       Return NextDBlockName
    End Function
 
    Public Function PrintAll()
@@ -270,7 +263,6 @@ Public Class RainbowCartCore
        Next
        sResult = sResult & "</table>"
        PrintAll = sResult
-       Return PrintAll
    End Function
 
    Public Sub InitBaseForm(ByVal sFilename As String)
@@ -656,7 +648,6 @@ Public Class RainbowCartCore
            val = Left(val, leng) & "..."
        End If
        setlen = val
-       Return setlen
    End Function
 
 
@@ -680,7 +671,6 @@ Public Class RainbowCartCore
        Dim sql As Object
        sql = "Select paytype From Paydefault Where ID=" & ToSQL(key, "Number")
        GetPaydefault = DSQLLookUp(sql)
-       Return GetPaydefault
    End Function
    Sub AuthUser(ByVal url)
 

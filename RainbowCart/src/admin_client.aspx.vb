@@ -12,7 +12,7 @@ Public Class admin_client : Inherits RainbowCartAdminBaseForm
         Dim usernumid = Replace(Request.Form("usernum"), "'", "")
         If usernumid = "" Then Exit Sub
         Dim ids As New List(Of String)
-        For Each part As String In CStr(usernumid).Split(","c)
+        For Each part As String In usernumid.Split(","c)
             Dim num As Long
             If Long.TryParse(Trim(part), num) Then ids.Add(num.ToString())
         Next

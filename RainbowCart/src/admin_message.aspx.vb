@@ -128,8 +128,8 @@ Public Class admin_message
         '--------------------------------------
 
         'Next Page
-        Me.SetVar("PrevPage", CInt(iPage) - 1)
-        Me.SetVar("NextPage", CInt(iPage) + 1)
+        Me.SetVar("PrevPage", iPage - 1)
+        Me.SetVar("NextPage", iPage + 1)
 
         'First Page
         If iPage = 1 Then

@@ -27,7 +27,7 @@ Public Class admin_order
         Dim postedIds = Replace(Request.Form("id"), "'", "")
 
         Dim idList As New List(Of String)
-        For Each idPart As String In Split(CStr(postedIds), ",")
+        For Each idPart As String In Split(postedIds, ",")
             Dim idValue As Long
             If Long.TryParse(Trim(idPart), idValue) Then idList.Add(idValue.ToString())
         Next

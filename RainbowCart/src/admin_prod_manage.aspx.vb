@@ -85,10 +85,10 @@ Public Class admin_prod_manage
             ' online takes an integer or the words True or False. Any other value adds no filter.
             If online <> "" Then
                 Dim onlineValue As Long
-                If Long.TryParse(CStr(online), onlineValue) Then
+                If Long.TryParse(online, onlineValue) Then
                     sSearch = sSearch & " and online = " & onlineValue
-                ElseIf String.Compare(CStr(online), "True", True) = 0 OrElse String.Compare(CStr(online), "False", True) = 0 Then
-                    sSearch = sSearch & " and online = " & CStr(online)
+                ElseIf String.Compare(online, "True", True) = 0 OrElse String.Compare(online, "False", True) = 0 Then
+                    sSearch = sSearch & " and online = " & online
                 End If
             End If
 

@@ -20,14 +20,14 @@ Public Class search
         '1、得到查詢地圖
         If LarCode <> "" Then
             sqlWhere = sqlWhere & " and LarCode=" & ToSQL(LarCode, "Text")
-            SearchMap = "&gt;" & Server.HtmlEncode(CStr(LarCode))
+            SearchMap = "&gt;" & Server.HtmlEncode(LarCode)
         End If
 
         Dim word = Keywords
         word = Replace(word, "'", "''")
         If Keywords <> "" Then
             sqlWhere = sqlWhere & " and (ProdName like '%" & word & "%' or Model like '%" & word & "%' or ProdDisc like  '%" & word & "%')"
-            SearchMap = SearchMap & "&gt;" & "「" & Server.HtmlEncode(CStr(Keywords)) & "」商品"
+            SearchMap = SearchMap & "&gt;" & "「" & Server.HtmlEncode(Keywords) & "」商品"
         End If
         If (SearchMap = "") Then SearchMap = "&gt;所有商品"
 
@@ -103,8 +103,8 @@ Public Class search
         dr.Close()
         dr = Nothing
         '6、產生分页
-        If LarCode <> "" Then sentParam = "&LarCode=" & Server.UrlEncode(CStr(LarCode))
-        If Keywords <> "" Then sentParam = sentParam & "&keywords=" & Server.UrlEncode(CStr(Keywords))
+        If LarCode <> "" Then sentParam = "&LarCode=" & Server.UrlEncode(LarCode)
+        If Keywords <> "" Then sentParam = sentParam & "&keywords=" & Server.UrlEncode(Keywords)
         SetVar("PrevPage", iPage - 1 & sentParam)
         SetVar("NextPage", iPage + 1 & sentParam)
         If iPage = 1 Then SetVar("NavigatorFirstPage", "_")
