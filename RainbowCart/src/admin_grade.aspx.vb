@@ -1,11 +1,6 @@
-Imports MailPOST.Config
-Imports MailPOST.SmtpMail
-Imports MailPOST.smtp
-Imports mailpost.publicfun
 Imports System
 Imports System.Web
 Imports System.Web.mail
-Imports System.Web.UI.DataGrid
 Imports System.Web.UI.WebControls
 Imports System.Data.OleDb
 Imports System.text.regularexpressions

@@ -1,5 +1,3 @@
-Imports MailPOST.Config
-Imports MailPOST.SmtpMail
 Imports System.Data.OleDb
 
 Public Class admin_grade_add
