@@ -155,7 +155,7 @@ Public Class MailHelper
         If Not Reg.IsAuthed Then
             Throw New System.Exception("註冊資訊不符，請先輸入 Reg.RegCode、Reg.RegName 註冊資料或洽弈飛資訊 http://jalroNex.Net")
         End If
-        Dim ResoucesList As New ArrayList
+        Dim ResourcesList As New ArrayList
 
         mailObj = New System.Net.Mail.MailMessage()
         With mailObj
@@ -231,7 +231,7 @@ Public Class MailHelper
                         .Body = .Body.Replace(filepath, String.Format("cid:{0}", linkImage.ContentId))
 
                         ' Add it to our collection which we'll link to the Body
-                        ResoucesList.Add(linkImage)
+                        ResourcesList.Add(linkImage)
                         i = i + 1
                     End If
                 End If
@@ -241,8 +241,8 @@ Public Class MailHelper
             ' Built after all replacements so the view carries the cid references. The linked
             ' resources are attached to this view.
             v = System.Net.Mail.AlternateView.CreateAlternateViewFromString(.Body, Nothing, "text/html")
-            For i = 0 To ResoucesList.Count - 1 Step 1
-                v.LinkedResources.Add(CType(ResoucesList(i), LinkedResource))
+            For i = 0 To ResourcesList.Count - 1 Step 1
+                v.LinkedResources.Add(CType(ResourcesList(i), LinkedResource))
             Next
             .AlternateViews.Add(v)
 
@@ -263,9 +263,9 @@ Public Class MailHelper
         Finally
             ' The image streams are read during Send, so they are closed only afterwards, also
             ' when Send fails.
-            For i = 0 To ResoucesList.Count - 1 Step 1
-                Dim LinkedImag As LinkedResource = CType(ResoucesList(i), LinkedResource)
-                LinkedImag.ContentStream.Close()
+            For i = 0 To ResourcesList.Count - 1 Step 1
+                Dim LinkedImage As LinkedResource = CType(ResourcesList(i), LinkedResource)
+                LinkedImage.ContentStream.Close()
             Next
             mailObj.Attachments.Dispose()
         End Try
