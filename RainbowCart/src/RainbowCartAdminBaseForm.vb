@@ -27,11 +27,9 @@ Public MustInherit Class RainbowCartAdminBaseForm
 	End Sub
 
 	Public Sub InitAdminBase()
-        Dim IsAdmin = False
-
         ' An empty Session("Admin") means not logged in. The referer is passed on so that login
         ' can send the user back.
-        If (IsAdmin = False And HttpContext.Current.Session("Admin") = "") Then
+        If HttpContext.Current.Session("Admin") = "" Then
             HttpContext.Current.Response.Redirect("admin_login.aspx?returnUrl=" & HttpUtility.UrlEncode(HTTP_REFERER))
         End If
 

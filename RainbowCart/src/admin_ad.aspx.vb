@@ -40,11 +40,11 @@ Public Class admin_ad
             If Not Integer.TryParse(part, n) Then Exit Sub
         Next
 
-        Dim ht As New ArrayList
-        ht.Add(New Object() {"@Content", GetParam("Content")})
-        ht.Add(New Object() {"@Url", GetParam("Url")})
-        ht.Add(New Object() {"@target", GetParam("target")})
-        ExecuteNonQuery("Update Marquee Set Content=@Content,Url=@Url,target=@target where MarNum in (" & id & ")", ht)
+        Dim params As New ArrayList
+        params.Add(New Object() {"@Content", GetParam("Content")})
+        params.Add(New Object() {"@Url", GetParam("Url")})
+        params.Add(New Object() {"@target", GetParam("target")})
+        ExecuteNonQuery("Update Marquee Set Content=@Content,Url=@Url,target=@target where MarNum in (" & id & ")", params)
     End Sub
 
     Sub ReBindDataGrid()

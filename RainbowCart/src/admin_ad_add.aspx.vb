@@ -11,11 +11,11 @@ Public Class admin_ad_add
     End Sub
 
     Sub Update()
-        Dim ht As New ArrayList
-        ht.Add(New Object() {"@Content", GetParam("Content")})
-        ht.Add(New Object() {"@Url", GetParam("Url")})
-        ht.Add(New Object() {"@target", GetParam("target")})
-        ExecuteNonQuery("Insert into Marquee(Content,Url,target) values(@Content,@Url,@target)", ht)
+        Dim params As New ArrayList
+        params.Add(New Object() {"@Content", GetParam("Content")})
+        params.Add(New Object() {"@Url", GetParam("Url")})
+        params.Add(New Object() {"@target", GetParam("target")})
+        ExecuteNonQuery("Insert into Marquee(Content,Url,target) values(@Content,@Url,@target)", params)
         Response.Redirect("admin_ad.aspx")
     End Sub
 

@@ -26,11 +26,11 @@ Public Class admin_administrator
             drData = Nothing
         End If
 
-        Dim ht As New ArrayList
-        ht.Add(New Object() {"@username", GetParam("username")})
-        ht.Add(New Object() {"@password", GetParam("password")})
-        ht.Add(New Object() {"@Admin", Session("Admin")})
-        ExecuteNonQuery("Update Admin Set [username]=@username,[password]=@password Where username=@Admin", ht)
+        Dim params As New ArrayList
+        params.Add(New Object() {"@username", GetParam("username")})
+        params.Add(New Object() {"@password", GetParam("password")})
+        params.Add(New Object() {"@Admin", Session("Admin")})
+        ExecuteNonQuery("Update Admin Set [username]=@username,[password]=@password Where username=@Admin", params)
         If Session("Admin") <> GetParam("username") Then
             Session("Admin") = GetParam("username")
         End If

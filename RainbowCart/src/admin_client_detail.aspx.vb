@@ -39,15 +39,15 @@ Public Class admin_client_detail : Inherits RainbowCartAdminBaseForm
     ''' <summary>
     ''' 用來定義回傳折扣率的方法
     ''' </summary>
-    ''' <param name="kou">用會員類別取得要計算的折扣率</param>
-    Function KouDefine(ByVal kou As String)
+    ''' <param name="userType">用會員類別取得要計算的折扣率</param>
+    Function KouDefine(ByVal userType As String)
         Dim rtnValue
         Dim dr As System.Data.OleDb.OleDbDataReader = ExecuteReader("select * from Kou")
         While dr.Read
             Dim kouType As String = GetValue(dr, "UserType")
             SetVar("UserType", kouType)
             SetVar("selected", "")
-            If kouType = kou Then
+            If kouType = userType Then
                 rtnValue = GetValue(dr, "UserKou")
                 SetVar("selected", "selected")
             End If

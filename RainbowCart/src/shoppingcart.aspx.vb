@@ -141,10 +141,8 @@ Public Class shoppingcart
         Parse("FormShoppingCart", False)
     End Sub
     Sub PutToShopBag(ByVal ProdId, ByRef ProductList)
-        Dim MyLen As Integer
         ProdId = Replace(ProdId, "'", "''")
-        MyLen = Len(ProductList)
-        If MyLen = 0 Then
+        If Len(ProductList) = 0 Then
             ProductList = "'" & ProdId & "'"
         Else
             If InStr(ProductList, "'" & ProdId & "'") <= 0 Then
